@@ -1,0 +1,3 @@
+Public Enum enumDummy
+    dummy = 0
+End Enum
