@@ -1,0 +1,23 @@
+-- Part 002: the tables that planned working hours are computed from.
+CREATE TABLE Personal (
+  PersonalNr INT PRIMARY KEY,
+  fkRegelarbeitszeit INT
+);
+-- A technician's regular schedule: up to three von/bis slots "HH:mm" per weekday, "00:00" = unused.
+CREATE TABLE RegelArbeitsZeit (
+  ID INTEGER PRIMARY KEY AUTOINCREMENT,
+  MonVon1 TEXT DEFAULT '00:00', MonBis1 TEXT DEFAULT '00:00', MonVon2 TEXT DEFAULT '00:00', MonBis2 TEXT DEFAULT '00:00', MonVon3 TEXT DEFAULT '00:00', MonBis3 TEXT DEFAULT '00:00',
+  DieVon1 TEXT DEFAULT '00:00', DieBis1 TEXT DEFAULT '00:00', DieVon2 TEXT DEFAULT '00:00', DieBis2 TEXT DEFAULT '00:00', DieVon3 TEXT DEFAULT '00:00', DieBis3 TEXT DEFAULT '00:00',
+  MitVon1 TEXT DEFAULT '00:00', MitBis1 TEXT DEFAULT '00:00', MitVon2 TEXT DEFAULT '00:00', MitBis2 TEXT DEFAULT '00:00', MitVon3 TEXT DEFAULT '00:00', MitBis3 TEXT DEFAULT '00:00',
+  DonVon1 TEXT DEFAULT '00:00', DonBis1 TEXT DEFAULT '00:00', DonVon2 TEXT DEFAULT '00:00', DonBis2 TEXT DEFAULT '00:00', DonVon3 TEXT DEFAULT '00:00', DonBis3 TEXT DEFAULT '00:00',
+  FreVon1 TEXT DEFAULT '00:00', FreBis1 TEXT DEFAULT '00:00', FreVon2 TEXT DEFAULT '00:00', FreBis2 TEXT DEFAULT '00:00', FreVon3 TEXT DEFAULT '00:00', FreBis3 TEXT DEFAULT '00:00',
+  SamVon1 TEXT DEFAULT '00:00', SamBis1 TEXT DEFAULT '00:00', SamVon2 TEXT DEFAULT '00:00', SamBis2 TEXT DEFAULT '00:00', SamVon3 TEXT DEFAULT '00:00', SamBis3 TEXT DEFAULT '00:00',
+  SonVon1 TEXT DEFAULT '00:00', SonBis1 TEXT DEFAULT '00:00', SonVon2 TEXT DEFAULT '00:00', SonBis2 TEXT DEFAULT '00:00', SonVon3 TEXT DEFAULT '00:00', SonBis3 TEXT DEFAULT '00:00'
+);
+-- Holidays: Datum is the text yyyyMMdd, Art "1" = paid, times "HH:mm".
+CREATE TABLE FeierTage (
+  Datum TEXT PRIMARY KEY,
+  Art TEXT,
+  vonUhrzeit TEXT,
+  bisUhrzeit TEXT
+);
