@@ -43,12 +43,20 @@ Namespace ALVEDOR.Basics.bnNETDbConn
         ''' (0 = ran) and leaves the recordset empty.
         ''' </summary>
         Public Sub SQL(ByVal sSQL As String, ByVal sName As String, ByRef nError As Short, Optional ByVal nMode As Integer = 0)
+            SQL(sSQL, sName, nError, nMode, New Object() {})
+        End Sub
+
+        ''' <summary>The same, with the values of the statement's ? placeholders in order.</summary>
+        Public Sub SQL(ByVal sSQL As String, ByVal sName As String, ByRef nError As Short, ByVal nMode As Integer, ByVal ParamArray aValues() As Object)
             nError = 0
             m_Names.Clear() : m_BaseTables.Clear() : m_BaseColumns.Clear() : m_Rows.Clear()
             m_nPos = 0 : m_nMode = enuMode.None : m_Changed.Clear()
             m_sTable = BaseTable(sSQL)
             Try
                 Using cmd As SqliteCommand = m_oDB.Command(sSQL)
+                    For Each oValue As Object In aValues
+                        cmd.Parameters.Add(New SqliteParameter With {.Value = DbValue(oValue, "")})
+                    Next
                     Using r As SqliteDataReader = cmd.ExecuteReader()
                         If r.FieldCount > 0 Then
                             Dim oSchema As DataTable = r.GetSchemaTable()

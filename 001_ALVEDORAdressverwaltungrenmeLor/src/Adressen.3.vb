@@ -320,17 +320,17 @@ Partial Public Class Adressen
         If sAdrNrAEnd.IndexOf("*") > -1 Then
             sAdrNrAEnd = sAdrNrAEnd.Replace("*", "%")
             If _addressService.SQL.QueryAdrNrAMax(sAdrNrAEnd) Then
-                If _addressService.SQL.rsAdrNrA.RecordCount > 0 Then
-                    If CStr(_addressService.SQL.rsAdrNrA.Field("AdrNrAMax")) <> "" Then
-                        sAdrNrAEnd = CStr(_addressService.SQL.rsAdrNrA.Field("AdrNrAMax"))
+                If _addressService.SQL.AddressANumberRecordset.RecordCount > 0 Then
+                    If CStr(_addressService.SQL.AddressANumberRecordset.Field("AdrNrAMax")) <> "" Then
+                        sAdrNrAEnd = CStr(_addressService.SQL.AddressANumberRecordset.Field("AdrNrAMax"))
                     End If
                 End If
             End If
 
             ' The max-number recordset is released here whatever the lookup returned, so it never
             ' outlives this branch.
-            _addressService.SQL.rsAdrNrA.Dispose()
-            _addressService.SQL.rsAdrNrA = Nothing
+            _addressService.SQL.AddressANumberRecordset.Dispose()
+            _addressService.SQL.AddressANumberRecordset = Nothing
         End If
 
         If Not _addressService.SQL.QueryAdressen(sAdrNrAStart, sAdrNrAEnd, nAddressRange) Then
@@ -409,10 +409,10 @@ Partial Public Class Adressen
         ' "10,20" becomes "10%' OR adrAdressen.AdrNrGes LIKE '20", one LIKE alternative per
         ' comma-separated part.
         If InStr(sAdrNrA, ",") > 0 Then
-            sSearchExpression = modSQL.SQLReplace(sAdrNrA)
+            sSearchExpression = _addressService.SQL.SQLReplace(sAdrNrA)
             sSearchExpression = (sSearchExpression.Replace(",", "%' OR adrAdressen.AdrNrGes LIKE '"))
         Else
-            sSearchExpression = modSQL.SQLReplace(sAdrNrA)
+            sSearchExpression = _addressService.SQL.SQLReplace(sAdrNrA)
         End If
 
         If Not _addressService.SQL.QueryAdressen(sSearchExpression, nAddressRange) Then

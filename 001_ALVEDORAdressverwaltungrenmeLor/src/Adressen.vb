@@ -66,7 +66,7 @@ Partial Public Class Adressen
 
     ' Liefert das Element am angegebenen Index
     ' ========================================
-    Public Property Item(ByVal nIndex As Integer) As Adresse
+    Default Public Property Item(ByVal nIndex As Integer) As Adresse
         Get
             ' nIndex must lie in 0 to Count - 1; before the first NewAdresse or Add the array
             ' is still Nothing and any access throws.

@@ -56,7 +56,7 @@ Public Class Anreden
     ''' <summary>
     ''' Indexes the array directly without checking Count, so only 0 to Count-1 hold loaded entries.
     ''' </summary>
-    Public Property Item(ByVal nIndex As Integer) As Salutation
+    Default Public Property Item(ByVal nIndex As Integer) As Salutation
         Get
             Return m_Anreden(nIndex)
         End Get

@@ -79,7 +79,7 @@ Imports ALVEDOR.Common
 	''' <value></value>
 	''' <returns>Instance der Bank an der Stelle nIndex</returns>
 	''' <remarks></remarks>
-	Public Property Item(ByVal nIndex As Integer) As Bank
+	Default Public Property Item(ByVal nIndex As Integer) As Bank
 		Get
 			' The index is not range checked. Item(0) can still be read when Count is 0, because
 			' NewBank leaves a default slot.

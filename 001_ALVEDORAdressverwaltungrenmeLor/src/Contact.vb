@@ -75,15 +75,16 @@ Option Explicit On
     End Property
 	
     ''' <summary>
-    ''' The contact value is exposed as a getter and setter method pair rather than a property.
+    ''' The contact value: the number, mail address or other text of the entry.
     ''' </summary>
-    Public Function get_Kontakt() As String
-        Return m_sKontakt
-    End Function
-
-    Public Sub set_Kontakt(ByVal Value As String)
-        m_sKontakt = Value
-    End Sub
+    Public Property Kontakt() As String
+        Get
+            Return m_sKontakt
+        End Get
+        Set(ByVal Value As String)
+            m_sKontakt = Value
+        End Set
+    End Property
 	
     Public Property KontaktArt() As enuKontaktArt
         Get

@@ -5,13 +5,12 @@ Imports ALVEDOR.Common.bnNETBasis
 ''' Klasse Kontakte
 ''' </summary>
 <Serializable(), _
-System.Runtime.InteropServices.Guid("E21BC8A3-6C24-4913-9EEE-F5CEBB4EDD08"), _
 ComClass(Kontakte.ClassId, Kontakte.InterfaceId, Kontakte.EventsId)> _
 Public Class Kontakte
 
 #Region "COM GUIDs"
   ''' <summary>
-  ''' These ids must match the Guid attribute above. They fix the COM identity of the class, so
+  ''' These ids, handed to ComClass, fix the COM identity of the class, so
   ''' changing them breaks registered COM callers.
   ''' </summary>
   Public Const ClassId As String = "E21BC8A3-6C24-4913-9EEE-F5CEBB4EDD08"
@@ -631,7 +630,6 @@ End Class
 ''' Klasse Location
 ''' </summary>
 <Serializable(), _
-System.Runtime.InteropServices.Guid("4A7B8CF1-7631-4563-9EBC-CF4417479580"), _
 ComClass(Location.ClassId, Location.InterfaceId, Location.EventsId)> _
 Public Class Location
 

@@ -326,7 +326,9 @@ Public Class AddressServer
     ''' The ANSI variant. It returns the number of characters copied, without the terminating
     ''' null.
     ''' </summary>
+#If Not KERNEL32_STANDIN Then
     Friend Declare Function GetPrivateProfileString Lib "kernel32.dll" Alias "GetPrivateProfileStringA" (ByVal lpApplicationName As String, ByVal lpKeyName As String, ByVal lpDefault As String, ByVal lpReturnedString As System.Text.StringBuilder, ByVal nSize As Integer, ByVal lpFileName As String) As Integer
+#End If
     ''' <summary>
     ''' Shared, so it is set for all AddressServer instances at once.
     ''' </summary>

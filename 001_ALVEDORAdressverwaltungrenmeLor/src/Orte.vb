@@ -33,7 +33,9 @@ Public Class Orte
     ''' The Ansi variant passes strings as ANSI text and writes at most nSize characters, including
     ''' the terminating zero, into the StringBuilder.
     ''' </summary>
+#If Not KERNEL32_STANDIN Then
     Private Declare Ansi Function GetPrivateProfileString Lib "kernel32.dll" Alias "GetPrivateProfileStringA" (ByVal lpApplicationName As String, ByVal lpKeyName As String, ByVal lpDefault As String, ByVal lpReturnedString As System.Text.StringBuilder, ByVal nSize As Integer, ByVal lpFileName As String) As Integer
+#End If
 
     ''' <summary>
     ''' COM creation needs this parameterless constructor. The address server stays Nothing until
@@ -70,7 +72,7 @@ Public Class Orte
     ''' Reads and writes the array slot directly, so nIndex must lie within the array bounds. After
     ''' a Find with no hits the array still has one blank slot while Count is 0.
     ''' </summary>
-    Public Property Item(ByVal nIndex As Integer) As ALVEDOR.Adressverwaltung.renmeLor.Location
+    Default Public Property Item(ByVal nIndex As Integer) As ALVEDOR.Adressverwaltung.renmeLor.Location
         Get
             Item = m_Orte(nIndex)
         End Get

@@ -71,7 +71,7 @@ Imports ALVEDOR.Basics.bnNETDbConn
     End Get
   End Property
 
-  Public Property Item(ByVal nIndex As Integer) As Selection
+  Default Public Property Item(ByVal nIndex As Integer) As Selection
     Get
       ' Zero-based. An index past the array's end throws, and one past Count can return a stale or
       ' placeholder entry.

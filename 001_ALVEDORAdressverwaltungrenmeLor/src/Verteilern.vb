@@ -42,7 +42,7 @@ Public Class Verteilern
     ''' <summary>
     ''' This indexes the backing array directly. Valid indices are 0 to Count - 1.
     ''' </summary>
-    Public Property Item(ByVal nIndex As Integer) As AddressDistributor
+    Default Public Property Item(ByVal nIndex As Integer) As AddressDistributor
         Get
             Return m_Verteiler(nIndex)
         End Get

@@ -221,7 +221,7 @@ Public Class AdressVerteilern
             ' The key is the SQL-escaped AdrNrGes followed by the first Verteiler's ID,
             ' left-padded to six digits. For example, ID 42 gives "000042". Only the last six
             ' digits of a longer ID are kept.
-            .AdressVerteilerKey = modSQL.SQLReplace(.AdrNrGes) & Right("000000" & .Verteiler.Item(0).VerteilerID.ToString, 6)
+            .AdressVerteilerKey = m_oAdrSrv.SQL.SQLReplace(.AdrNrGes) & Right("000000" & .Verteiler.Item(0).VerteilerID.ToString, 6)
         End With
 
         ' Item(0) of the Verteiler must exist, because the key above is built from it.
