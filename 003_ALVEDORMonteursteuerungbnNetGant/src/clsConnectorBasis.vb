@@ -11,7 +11,9 @@ Friend Class clsConnectorBasis
     ''' </summary>
     Private Shared _dbPathProgramme As clsBnAxNETDbPath = Nothing
     Private Shared _bLogingEnabled As Boolean = False
+#If Not KERNEL32_STANDIN Then
     Private Declare Function GetPrivateProfileString Lib "kernel32.dll" Alias "GetPrivateProfileStringA" (ByVal lpApplicationName As String, ByVal lpKeyName As String, ByVal lpDefault As String, ByVal lpReturnedString As System.Text.StringBuilder, ByVal nSize As Integer, ByVal lpFileName As String) As Integer
+#End If
 
     Friend Shared ReadOnly Property dbPathProgramme As clsBnAxNETDbPath
         Get

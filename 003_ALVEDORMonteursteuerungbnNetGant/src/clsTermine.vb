@@ -22,6 +22,7 @@ Partial Public Class clsTermine
     ''' <summary>
     ''' This uses the ANSI entry point, so strings are marshalled as ANSI text.
     ''' </summary>
+#If Not KERNEL32_STANDIN Then
     Private Declare Function GetPrivateProfileString Lib "kernel32" Alias "GetPrivateProfileStringA" (
     ByVal lpApplicationName As String,
     ByVal lpKeyName As String,
@@ -29,6 +30,7 @@ Partial Public Class clsTermine
     ByVal lpReturnedString As System.Text.StringBuilder,
     ByVal nSize As Integer,
     ByVal lpFileName As String) As Integer
+#End If
 
 #End Region
 
@@ -57,7 +59,7 @@ Partial Public Class clsTermine
     ''' Indexes are zero-based, valid from 0 to Count - 1. This is hidden from COM clients.
     ''' </summary>
     <ComVisible(False)>
-    Public Property Item(ByVal Index As Integer) As clsTermin
+    Default Public Property Item(ByVal Index As Integer) As clsTermin
         Get
             Item = m_ArrTermine(Index)
         End Get
@@ -160,7 +162,7 @@ Partial Public Class clsTermine
         End With
     End Sub
 
-    Public Overloads Function Find(ByVal Firstdate As Date, ByVal LastDate As Date) As Boolean
+    Public Function Find(ByVal Firstdate As Date, ByVal LastDate As Date) As Boolean
 
 
         Dim dbaddnew As clsConnDB

@@ -38,7 +38,7 @@ Imports System.IO
     End Structure
     Public arrAusnahmen() As structAusnahmen
 #Region " Eigenschaften "
-    Public Property Item(ByVal Index As Integer) As clsUser
+    Default Public Property Item(ByVal Index As Integer) As clsUser
         Get
             ' No check against Count; an index past the array throws.
             Item = m_ArrUsers(Index)

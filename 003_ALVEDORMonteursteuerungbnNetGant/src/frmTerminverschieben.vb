@@ -97,7 +97,7 @@ Public Class frmTerminverschieben
         'Anmeldeverfahren bereits erfasst haben bzgl. der Mobilfunknummer, sprich, wir
         'müssen hier mit zwei Datenbestände arbeiten (ACCESS für Monteurstamm und evt. SQL für Adressdaten)
         '---------------------------------------------------------------------------------
-        Dim tAdrSrv As clsNETAdrSrv = New clsNETAdrSrv
+        Dim tAdrSrv As AddressServer = New AddressServer
         Dim tAdress As Adressen = New Adressen(tAdrSrv)
 
         tAdrSrv.Init(AppPath, LoginInfo, BenutztEigeneGrdDaten, DemoVersion)
@@ -107,7 +107,7 @@ Public Class frmTerminverschieben
         Subunternehmer.AdressServer = tAdrSrv
         ' The message header uses the first matching subcontractor. It holds name;street;town;main
         ' phone;main mobile, followed by a line with "-".
-        Subunternehmer.Find(TerminNEU.Adresse, Adressen.enuAddressRange.Subunternehmern)
+        Subunternehmer.Find(TerminNEU.Adresse, Adressen.enuAddressRange.AddressFull)
 
         If Subunternehmer.Count > 0 Then
             lstrMaiMessage = Subunternehmer.Item(0).Name & ";" & Subunternehmer.Item(0).Strasse & ";" & Subunternehmer.Item(0).Ort(0).Ort & ";" & Subunternehmer.Item(0).HauptTelefon(0).Kontakt & ";" & Subunternehmer.Item(0).HauptMobil(0).Kontakt & vbCrLf + "-" + vbCrLf
