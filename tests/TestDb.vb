@@ -2,7 +2,7 @@ Imports Mono.Data.Sqlite
 
 <Assembly: CollectionBehavior(DisableTestParallelization:=True)>
 
-''' <summary>A fresh AppPath folder with alvedor.db built from the parts' schema.sql files.</summary>
+''' <summary>A fresh AppPath folder with alvedor.db built from the parts' schema.sql files, and their sample settings.</summary>
 Public Class TestDb
     Implements IDisposable
 
@@ -18,6 +18,9 @@ Public Class TestDb
         For Each sPart As String In IO.Directory.GetDirectories(sRoot, "00*").OrderBy(Function(s) s)
             Dim sSchema As String = IO.Path.Combine(sPart, "src", "schema.sql")
             If IO.File.Exists(sSchema) Then Run(IO.File.ReadAllText(sSchema))
+            For Each sIni As String In IO.Directory.GetFiles(IO.Path.Combine(sPart, "src"), "*.ini")
+                IO.File.Copy(sIni, AppPath & IO.Path.GetFileName(sIni))
+            Next
         Next
     End Sub
 

@@ -183,7 +183,6 @@ CREATE TABLE adrKontakte (
   TelNrN TEXT COLLATE NOCASE,
   AnsprechpartnerId INT
 );
-CREATE INDEX adrKontakte_AdrNrGes ON adrKontakte (AdrNrGes);
 
 -- Contact persons of an address; the key is counted by the database and read back after an insert.
 -- Geburtstag is only read (into a String property), never written by the code.
@@ -209,8 +208,6 @@ CREATE TABLE adrTextRecherche (
   SuchWort TEXT COLLATE NOCASE,
   AdrNrGes TEXT COLLATE NOCASE
 );
-CREATE INDEX adrTextRecherche_SuchWort ON adrTextRecherche (SuchWort);
-CREATE INDEX adrTextRecherche_AdrNrGes ON adrTextRecherche (AdrNrGes, SuchWort);
 
 -- Discounts; RabattKey = AdrNrGes & Katalog & RabattGruppe.
 CREATE TABLE adrRabatte (
