@@ -621,11 +621,11 @@ Public Class Orte
                 ' Location.
                 If m_Orte(nC) Is Nothing Then m_Orte(nC) = New Location
                 With m_Orte(nC)
-                    ' Only these five fields are read, so PLZN and Changed keep whatever the
-                    ' object already held.
+                    ' Changed is not read, so it keeps whatever the object already held.
                     .OrtId = CInt(RS.Field("OrtId"))
                     .Land = CStr(RS.Field("Land"))
                     .PLZ = CStr(RS.Field("PLZ"))
+                    .PLZN = CInt(RS.Field("PLZN"))
                     .Ort = CStr(RS.Field("Ort"))
                     .Typ = CType(CInt(RS.Field("OrtTyp")), Location.LocationType)
                 End With

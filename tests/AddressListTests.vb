@@ -1,0 +1,152 @@
+Imports ALVEDOR.Adressverwaltung.renmeLor
+
+''' <summary>Part 001: the master-data lists, as the host calls them.</summary>
+Public Class AddressListTests
+    Implements IDisposable
+
+    Private ReadOnly m_oDb As New TestDb()
+    Private ReadOnly m_oSrv As New AddressServer()
+
+    Public Sub New()
+        Assert.True(m_oSrv.Init(m_oDb.AppPath, "Firma" & vbTab & "TEST", False, False))
+        m_oSrv.SilentMode = True
+    End Sub
+
+    <Fact>
+    Public Sub Anreden()
+        Dim oListe As New Anreden(m_oSrv)
+        oListe.NewAnrede()
+        Dim oHerr As Salutation = oListe(0)
+        oHerr.Anrede = "Herr"
+        oHerr.Status = Salutation.enuStatus.statShow
+        oHerr.BriefAnredeID = 7
+        Assert.Equal(1, oListe.Add(oHerr))
+        Dim oFrau As New Salutation With {.Anrede = "Frau", .Status = Salutation.enuStatus.statShow, .BriefAnredeID = 7}
+        Assert.Equal(2, oListe.Add(oFrau))
+        Assert.Equal(3, oListe.Add(New Salutation With {.Anrede = "Firma"}))
+        Assert.Equal(4, oListe.Count)
+        Assert.Equal(2, oListe.IndexFromId(2))
+        Assert.Equal(2, oListe.Exists("FRAU", enuSearchType.SearchArray))
+        Assert.Equal(3, oListe.Exists("Firma", enuSearchType.SearchDatabase))
+        Assert.Equal(-1, oListe.Exists("Dr.", enuSearchType.SearchDatabase))
+
+        Assert.True(oListe.Find())
+        Assert.Equal(2, oListe.Count)
+        Assert.Equal("Frau", oListe(0).Anrede)
+        Assert.True(oListe.FindAll())
+        Assert.Equal(3, oListe.Count)
+        Assert.True(oListe.Find(2))
+        Assert.Equal(1, oListe.Count)
+        Assert.Equal(7, oListe(0).BriefAnredeID)
+
+        oFrau = New Salutation With {.AnredeID = 2, .Anrede = "Frau Dr.", .Status = Salutation.enuStatus.statHide, .BriefAnredeID = 7}
+        Assert.True(oListe.Update(0, oFrau))
+        Assert.Equal("Frau Dr.", m_oDb.Value("SELECT Anrede FROM adrAnreden WHERE AnredeID = 2"))
+        m_oDb.Run("UPDATE adrAnreden SET Anrede = 'Frau Prof.' WHERE AnredeID = 2")
+        Assert.True(oListe.Refresh(0))
+        Assert.Equal("Frau Prof.", oListe(0).Anrede)
+
+        Assert.True(oListe.FindAll())
+        Assert.True(oListe.ResetBriefAnredeId(7))
+        Assert.Equal(-1, oListe(oListe.IndexFromId(1)).BriefAnredeID)
+        Assert.Equal(0L, m_oDb.Value("SELECT COUNT(*) FROM adrAnreden WHERE BriefAnredeId = 7"))
+
+        m_oDb.Run("INSERT INTO adrAdressen (AdrNrGes, Anrede) VALUES ('A1', 1), ('A2', 1), ('B1', 2)")
+        Assert.Equal(2, oListe.AddressCount(1))
+        Assert.True(oListe.Delete(oListe.IndexFromId(3)))
+        Assert.Equal(2, oListe.Count)
+        Assert.Equal(-1, oListe.IndexFromId(3))
+        Assert.Equal(0L, m_oDb.Value("SELECT COUNT(*) FROM adrAnreden WHERE AnredeID = 3"))
+    End Sub
+
+    <Fact>
+    Public Sub BriefAnreden()
+        Dim oListe As New BriefAnreden(m_oSrv)
+        oListe.NewBriefAnrede()
+        oListe(0).BriefAnredeRaw = "Sehr geehrter $A $V $N"
+        oListe(0).Status = LetterSalutation.enuStatus.statShow
+        Assert.Equal(1, oListe.Add(oListe(0)))
+        Assert.Equal(2, oListe.Add(New LetterSalutation With {.BriefAnredeRaw = "Hallo $V", .Status = LetterSalutation.enuStatus.statShow}))
+        Assert.Equal(3, oListe.Add(New LetterSalutation With {.BriefAnredeRaw = "Guten Tag"}))
+        Assert.Equal(2, oListe.Exists("HALLO $V", enuSearchType.SearchArray))
+        Assert.Equal(3, oListe.Exists("Guten Tag", enuSearchType.SearchDatabase))
+        Assert.Equal(-1, oListe.Exists("Moin", enuSearchType.SearchDatabase))
+
+        Assert.True(oListe.Find())
+        Assert.Equal(2, oListe.Count)
+        Assert.Equal("Hallo $V", oListe(0).BriefAnredeRaw)
+        Assert.True(oListe.FindAll())
+        Assert.Equal(3, oListe.Count)
+        Assert.True(oListe.Find(1))
+        Assert.Equal(1, oListe.Count)
+        Assert.Equal(LetterSalutation.enuStatus.statShow, oListe(0).Status)
+        Assert.True(oListe.Update(0, New LetterSalutation With {.BriefAnredeID = 1, .BriefAnredeRaw = "Lieber $V"}))
+        Assert.Equal("Lieber $V", m_oDb.Value("SELECT BriefAnrede FROM adrBriefAnreden WHERE BriefAnredeID = 1"))
+        m_oDb.Run("UPDATE adrBriefAnreden SET BriefAnrede = 'Liebe $V' WHERE BriefAnredeID = 1")
+        Assert.True(oListe.Refresh(0))
+        Assert.Equal("Liebe $V", oListe(0).BriefAnredeRaw)
+        Assert.Equal(0, oListe.IndexFromId(1))
+
+        m_oDb.Run("INSERT INTO adrAdressen (AdrNrGes, BriefAnrede) VALUES ('A1', 1), ('A2', 2), ('A3', 2)")
+        Assert.Equal(2, oListe.AddressCount(2))
+        Assert.True(oListe.FindAll())
+        Assert.True(oListe.Delete(oListe.IndexFromId(3)))
+        Assert.Equal(2, oListe.Count)
+        Assert.Equal(0L, m_oDb.Value("SELECT COUNT(*) FROM adrBriefAnreden WHERE BriefAnredeID = 3"))
+
+        Dim oAdressen As New Adressen(m_oSrv)
+        oAdressen.NewAdresse()
+        oAdressen(0).Vorname = "Eva"
+        oAdressen(0).Name = "Muster"
+        oAdressen(0).Anrede(0).Anrede = "Frau"
+        Assert.Equal("Sehr geehrter Frau Eva Muster", oAdressen.ReplaceBriefAnredeShortCut("Sehr geehrter $A $V $N", oAdressen(0)))
+    End Sub
+
+    <Fact>
+    Public Sub Orte()
+        Dim oListe As New Orte()
+        oListe.AdressServer = m_oSrv
+        oListe.NewOrt()
+        oListe(0).Land = "D"
+        oListe(0).PLZ = "12345"
+        oListe(0).Ort = "Musterstadt"
+        Assert.Equal(1, oListe.Add(oListe(0)))
+        Assert.Equal(2, oListe.Add(New Location With {.Land = "D", .PLZ = "12345", .Ort = "Musterstadt", .Typ = Location.LocationType.Postfach}))
+        Assert.Equal(3, oListe.Add(New Location With {.Land = "CH", .PLZ = "CH-8001", .Ort = "Zürich"}))
+        Assert.Equal(3, oListe.Exists("ch", "8001", "zürich", Location.LocationType.Strasse, enuSearchType.SearchDatabase))
+
+        Assert.True(oListe.Find())
+        Assert.Equal(3, oListe.Count)
+        Assert.Equal(2, oListe.Exists("D", "12345", "musterstadt", Location.LocationType.Postfach, enuSearchType.SearchArray))
+        Assert.Equal(3, oListe.Exists("CH", "8001", "Zürich", Location.LocationType.Strasse, enuSearchType.SearchArray))
+        Assert.True(oListe.Find("12345", "D", Location.LocationType.Strasse))
+        Assert.Equal(1, oListe.Count)
+        Assert.Equal(1, oListe(0).OrtId)
+        Assert.True(oListe.Find("ort:Zürich", "", Location.LocationType.Strasse))
+        Assert.Equal("CH-8001", oListe(0).PLZ)
+        Assert.True(oListe.Find(2, Location.LocationType.Postfach))
+        Assert.Equal(Location.LocationType.Postfach, oListe(0).Typ)
+
+        Assert.True(oListe.Update(0, New Location With {.OrtId = 2, .Land = "D", .PLZ = "12346", .Ort = "Musterstadt", .Typ = Location.LocationType.Postfach}))
+        Assert.Equal(12346L, m_oDb.Value("SELECT PLZN FROM adrOrte WHERE OrtID = 2"))
+        m_oDb.Run("UPDATE adrOrte SET Ort = 'Musterdorf' WHERE OrtID = 2")
+        Assert.True(oListe.Refresh(0))
+        Assert.Equal("Musterdorf", oListe(0).Ort)
+
+        m_oDb.Run("INSERT INTO adrAdressen (AdrNrGes, Ort, OrtPstf) VALUES ('A1', 1, 2), ('A2', 1, -1), ('A3', 3, -1)")
+        Assert.Equal(2, oListe.AddressCount(1))
+        Assert.True(oListe.Find())
+        Assert.Equal(3, oListe(0).OrtId)
+        Assert.True(oListe.Delete(0))
+        Assert.Equal(2, oListe.Count)
+        Assert.Equal(0L, m_oDb.Value("SELECT COUNT(*) FROM adrOrte WHERE OrtID = 3"))
+
+        Assert.Equal("Schweiz", oListe.GetLaenderBezeichnung("CH"))
+        Assert.Equal("", oListe.GetLaenderBezeichnung("XX"))
+    End Sub
+
+    Public Sub Dispose() Implements IDisposable.Dispose
+        m_oSrv.Dispose()
+        m_oDb.Dispose()
+    End Sub
+End Class
