@@ -13,7 +13,7 @@ Public Class AddressListTests
     End Sub
 
     <Fact>
-    Public Sub Anreden()
+    Public Sub SalutationList()
         Dim oListe As New Anreden(m_oSrv)
         oListe.NewAnrede()
         Dim oHerr As Salutation = oListe(0)
@@ -60,7 +60,7 @@ Public Class AddressListTests
     End Sub
 
     <Fact>
-    Public Sub BriefAnreden()
+    Public Sub LetterSalutationList()
         Dim oListe As New BriefAnreden(m_oSrv)
         oListe.NewBriefAnrede()
         oListe(0).BriefAnredeRaw = "Sehr geehrter $A $V $N"
@@ -103,7 +103,7 @@ Public Class AddressListTests
     End Sub
 
     <Fact>
-    Public Sub Orte()
+    Public Sub PlaceList()
         Dim oListe As New Orte()
         oListe.AdressServer = m_oSrv
         oListe.NewOrt()
@@ -143,6 +143,126 @@ Public Class AddressListTests
 
         Assert.Equal("Schweiz", oListe.GetLaenderBezeichnung("CH"))
         Assert.Equal("", oListe.GetLaenderBezeichnung("XX"))
+    End Sub
+
+    <Fact>
+    Public Sub BankList()
+        Dim oListe As New Banken(m_oSrv)
+        oListe.NewBank()
+        oListe(0).Bank = "Sparkasse Musterstadt"
+        oListe(0).BLZ = "370 501 98"
+        oListe(0).BIC = "COLSDE33"
+        Assert.Equal(1, oListe.Add(oListe(0)))
+        Assert.Equal(2, oListe.Add(New Bank With {.Bank = "Volksbank", .BLZ = "100 900 00", .BIC = "BEVODEBB"}))
+        Assert.Equal(3, oListe.Add(New Bank With {.Bank = "Postbank", .BIC = "PBNKDEFF"}))
+        Assert.Equal(37050198L, m_oDb.Value("SELECT BLZN FROM adrBanken WHERE BankId = 1"))
+        Assert.Equal(2, oListe.Exists("bevodebb", "VOLKSBANK", enuSearchType.SearchArray))
+        Assert.Equal(3, oListe.Exists("PBNKDEFF", "Postbank", enuSearchType.SearchDatabase))
+        Assert.Equal(-1, oListe.Exists("PBNKDEFF", "Sparkasse", enuSearchType.SearchDatabase))
+
+        Assert.True(oListe.Find())
+        Assert.Equal(3, oListe.Count)
+        Assert.Equal("Postbank", oListe(0).Bank)
+        Assert.Equal(-1, oListe(0).BLZN)
+        Assert.True(oListe.Find("BEVODEBB"))
+        Assert.Equal(1, oListe.Count)
+        Assert.Equal(10090000, oListe(0).BLZN)
+        Assert.True(oListe.Find(1))
+        Assert.Equal("COLSDE33", oListe(0).BIC)
+        Assert.True(oListe.Update(New Bank With {.BankID = 1, .Bank = "Stadtsparkasse", .BLZ = "370 501 99", .BIC = "COLSDE33"}))
+        Assert.Equal("Stadtsparkasse", oListe(0).Bank)
+        Assert.Equal(37050199L, m_oDb.Value("SELECT BLZN FROM adrBanken WHERE BankId = 1"))
+        m_oDb.Run("UPDATE adrBanken SET Bank = 'Kreissparkasse' WHERE BankId = 1")
+        Assert.True(oListe.Refresh(0))
+        Assert.Equal("Kreissparkasse", oListe(0).Bank)
+
+        m_oDb.Run("INSERT INTO adrAdressen (AdrNrGes, Bank) VALUES ('A1', 3), ('A2', 3), ('A3', 1)")
+        Assert.Equal(2, oListe.AddressCount(3))
+        Assert.True(oListe.Find())
+        Assert.Equal("Postbank", oListe(1).Bank)
+        Assert.True(oListe.Delete(1))
+        Assert.Equal("Volksbank", oListe(1).Bank)
+        Assert.Equal(0L, m_oDb.Value("SELECT COUNT(*) FROM adrBanken WHERE BankId = 3"))
+    End Sub
+
+    <Fact>
+    Public Sub SelectionList()
+        Dim oListe As New Selekts()
+        oListe.AdressServer = m_oSrv
+        oListe.NewSelekt(Selekts.enuSelektIndex.Selekt1)
+        oListe(0).Selekt = "Kunde"
+        Assert.Equal(1, oListe.Add(oListe(0)))
+        Assert.Equal(2, oListe.Add(New Selection With {.Selekt = "Lieferant", .SelektIndex = 1}))
+        Assert.Equal(3, oListe.Add(New Selection With {.Selekt = "Kunde", .SelektIndex = 2}))
+        Assert.Equal(3, oListe.Exists("KUNDE", 2, enuSearchType.SearchArray))
+        Assert.Equal(1, oListe.Exists("Kunde", 1, enuSearchType.SearchDatabase))
+        Assert.Equal(-1, oListe.Exists("Lieferant", 2, enuSearchType.SearchDatabase))
+
+        Assert.True(oListe.Find(Selekts.enuSelektIndex.Selekt1))
+        Assert.Equal(2, oListe.Count)
+        Assert.Equal("Lieferant", oListe(1).Selekt)
+        Assert.True(oListe.Find(Selekts.enuSelektIndex.Selekt2))
+        Assert.Equal(1, oListe.Count)
+        Assert.Equal(3, oListe(0).SelektId)
+        Assert.True(oListe.Find(Selekts.enuSelektIndex.Selekt1, 2))
+        Assert.Equal("Lieferant", oListe(0).Selekt)
+        Assert.True(oListe.Update(New Selection With {.SelektId = 2, .Selekt = "Partner", .SelektIndex = 1}))
+        Assert.Equal("Partner", oListe(0).Selekt)
+        Assert.Equal("Partner", m_oDb.Value("SELECT Selekt FROM adrSelekts WHERE SelektID = 2"))
+        m_oDb.Run("UPDATE adrSelekts SET Selekt = 'Händler' WHERE SelektID = 2")
+        Assert.True(oListe.Refresh(0))
+        Assert.Equal("Händler", oListe(0).Selekt)
+
+        m_oDb.Run("INSERT INTO adrAdressen (AdrNrGes, Selekt1, Selekt2) VALUES ('A1', 1, 3), ('A2', 1, -1), ('A3', 2, 3)")
+        Assert.Equal(2, oListe.AddressCount(1, 1))
+        Assert.Equal(2, oListe.AddressCount(3, 2))
+        Assert.True(oListe.Delete(0))
+        Assert.Equal(0, oListe.Count)
+        Assert.Equal(0L, m_oDb.Value("SELECT COUNT(*) FROM adrSelekts WHERE SelektID = 2"))
+    End Sub
+
+    <Fact>
+    Public Sub ContactList()
+        Dim oListe As New Kontakte(m_oSrv)
+        oListe.NewKontakt(-1)
+        oListe(0).AdrNrGes = "MUE1"
+        oListe(0).KontaktArt = Contact.enuKontaktArt.Telefon
+        oListe(0).Kontakt = "0221 / 12 34-5"
+        Assert.Equal(1, oListe.Add(oListe(0)))
+        Assert.Equal(2, oListe.Add(New Contact With {.AdrNrGes = "MUE1", .KontaktArt = Contact.enuKontaktArt.Mail, .Kontakt = "info@mueller.de", .Name = "Büro"}))
+        Assert.Equal(3, oListe.Add(New Contact With {.AdrNrGes = "SCH1", .KontaktArt = Contact.enuKontaktArt.Fax, .Kontakt = "0221-999"}))
+        Assert.Equal("022112345", m_oDb.Value("SELECT TelNrN FROM adrKontakte WHERE KontaktId = 1"))
+        Assert.Equal("Ø", m_oDb.Value("SELECT KontaktName FROM adrKontakte WHERE KontaktId = 3"))
+
+        Assert.True(oListe.Find("MUE1"))
+        Assert.Equal(2, oListe.Count)
+        Assert.Equal(Contact.enuKontaktArt.Mail, oListe(1).KontaktArt)
+        Assert.Equal("022112345", oListe(0).TelNrN)
+        Assert.Equal(1, oListe.IndexFromId(2))
+        Assert.True(oListe.Find("", "", "022112345,0221999"))
+        Assert.Equal(2, oListe.Count)
+        Assert.Equal("SCH1", oListe(1).AdrNrGes)
+        Assert.True(oListe.Find("Büro", "info@mueller.de", ""))
+        Assert.Equal(1, oListe.Count)
+
+        Assert.True(oListe.Find("MUE1"))
+        Assert.True(oListe.Update(New Contact With {.KontaktID = 2, .AdrNrGes = "MUE1", .KontaktArt = Contact.enuKontaktArt.Mail, .Kontakt = "mail@mueller.de", .Name = "Büro"}))
+        Assert.Equal("mail@mueller.de", oListe(1).Kontakt)
+        Assert.Equal("mail@mueller.de", m_oDb.Value("SELECT Kontakt FROM adrKontakte WHERE KontaktId = 2"))
+        Assert.True(oListe.UpdateAnsprechpartner(0, 7, Contact.enuKontaktArtTyp.geschäftlich, "Hans Müller"))
+        Assert.Equal(7, oListe(0).AnsprechpartnerID)
+        Assert.Equal("Hans Müller", oListe(0).Name)
+        m_oDb.Run("UPDATE adrKontakte SET Bemerkung = 'nur vormittags' WHERE KontaktId = 1")
+        Assert.True(oListe.Refresh(0))
+        Assert.Equal("nur vormittags", oListe(0).Bemerkung)
+        Assert.Equal("Hans Müller", oListe(0).Name)
+        Assert.True(oListe.Find(7))
+        Assert.Equal(1, oListe.Count)
+        Assert.Equal(Contact.enuKontaktArtTyp.geschäftlich, oListe(0).KontaktArtTyp)
+
+        Assert.True(oListe.Delete(0))
+        Assert.Equal(0, oListe.Count)
+        Assert.Equal(0L, m_oDb.Value("SELECT COUNT(*) FROM adrKontakte WHERE KontaktId = 1"))
     End Sub
 
     Public Sub Dispose() Implements IDisposable.Dispose

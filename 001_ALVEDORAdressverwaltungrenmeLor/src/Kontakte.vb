@@ -331,6 +331,7 @@ Public Class Kontakte
         'Kontakt in Collection aktualisieren
         m_Kontakte(nIndex).AnsprechpartnerID = AnsprechpartnerId
         m_Kontakte(nIndex).KontaktArtTyp = KontaktArtTyp
+        m_Kontakte(nIndex).Name = sBezeichnung
 
         Return True
       End With
