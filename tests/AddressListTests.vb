@@ -265,6 +265,92 @@ Public Class AddressListTests
         Assert.Equal(0L, m_oDb.Value("SELECT COUNT(*) FROM adrKontakte WHERE KontaktId = 1"))
     End Sub
 
+    <Fact>
+    Public Sub ContactPersonList()
+        m_oDb.Run("INSERT INTO adrAnreden (AnredeID, Anrede, AnredeStatus, BriefAnredeId) VALUES (1, 'Herr', 1, -1)")
+        Dim oListe As New Ansprechpartnern()
+        oListe.AdressServer = m_oSrv
+        Dim oHans As New Ansprechpartner(m_oSrv) With {.AdrNrGes = "MUE1", .Nachname = "Müller", .Vorname = "Hans", .BenutzerFeld1 = "Einkauf"}
+        oHans.Anrede(0).AnredeID = 1
+        Dim nHans As Integer = oListe.Add(oHans)
+        Assert.True(nHans > 0)
+        Dim nEva As Integer = oListe.Add(New Ansprechpartner(m_oSrv) With {.AdrNrGes = "MUE1", .Vorname = "Eva"})
+        Assert.Equal(nHans + 1, nEva)
+        Assert.Equal(nEva, oListe(1).AnsprechpartnerID)
+        oListe.Add(New Ansprechpartner(m_oSrv) With {.AdrNrGes = "SCH1", .Nachname = "Schulz"})
+        m_oDb.Run("INSERT INTO adrKontakte (KontaktId, AdrNrGes, KontaktArt, KontaktArtTyp, Kontakt, KontaktName, Bemerkung, TelNrN, AnsprechpartnerId) VALUES (1, 'MUE1', 2, 1, 'hans@mueller.de', 'Hans', '', '-1', " & nHans & ")")
+
+        Assert.True(oListe.Find("MUE1"))
+        Assert.Equal(2, oListe.Count)
+        Assert.Equal("Eva", oListe(0).NameToString())
+        Assert.Equal("Müller, Hans", oListe(1).NameToString())
+        Assert.Equal("Herr", oListe(1).Anrede(0).Anrede)
+        Assert.Equal("hans@mueller.de", oListe(1).Kontakte(0).Kontakt)
+        Assert.Equal("Einkauf", oListe(1).BenutzerFeld1)
+        Assert.Equal("n/a", New Ansprechpartner().NameToString())
+
+        Dim oEva As Ansprechpartner = oListe(0)
+        oEva.Nachname = "Schmidt"
+        Assert.True(oListe.Update(oEva))
+        Assert.Equal("Schmidt", m_oDb.Value("SELECT Nachname FROM adrAnsprechpartner WHERE AnsprechpartnerId = " & nEva))
+        Assert.True(oListe.Find(nEva))
+        Assert.Equal(1, oListe.Count)
+        Assert.Equal("Schmidt, Eva", oListe(0).NameToString())
+
+        Assert.True(oListe.Find("MUE1"))
+        Assert.True(oListe.Delete(nHans))
+        Assert.Equal(1, oListe.Count)
+        Assert.Equal(nEva, oListe(0).AnsprechpartnerID)
+        Assert.Equal(0L, m_oDb.Value("SELECT COUNT(*) FROM adrAnsprechpartner WHERE AnsprechpartnerId = " & nHans))
+        Assert.Equal(0L, m_oDb.Value("SELECT COUNT(*) FROM adrKontakte"))
+    End Sub
+
+    <Fact>
+    Public Sub DiscountList()
+        m_oDb.Run("INSERT INTO adrAdressen (AdrNrGes, GenerellerNachlASs, AusgenommeneKostenarten) VALUES ('MUE1', 2.5, '3;7')")
+        Dim oListe As New Rabatte(m_oSrv)
+        oListe.NewRabatt()
+        With oListe.Item(0)
+            .AdrNrGes = "MUE1"
+            .RabattGruppe = "A"
+            .Rabatt = 10.5
+        End With
+        Assert.Equal("MUE1A", oListe.Add(oListe.Item(0)))
+        Assert.Equal("MUE1K1A", oListe.Add(New Discount With {.AdrNrGes = "MUE1", .Katalog = "K1", .RabattGruppe = "A", .Rabatt = 12}))
+        Assert.Equal("MUE1K1B", oListe.Add(New Discount With {.AdrNrGes = "MUE1", .Katalog = "K1", .RabattGruppe = "B", .Rabatt = 5}))
+        oListe.Add(New Discount With {.AdrNrGes = "SCH1", .RabattGruppe = "A", .Rabatt = 3})
+        Assert.Equal(2, oListe.IndexFromKey("MUE1K1A"))
+        Assert.Equal("MUE1K1B", oListe.Exists("mue1", "b", "k1", enuSearchType.SearchArray))
+        Assert.Equal("MUE1K1A", oListe.Exists("MUE1", "A", "K1", enuSearchType.SearchDatabase))
+        Assert.Equal("", oListe.Exists("MUE1", "B", "", enuSearchType.SearchDatabase))
+
+        Assert.True(oListe.Find("MUE1"))
+        Assert.Equal(3, oListe.Count)
+        Assert.Equal(12.0, oListe.Item(oListe.IndexFromKey("MUE1K1A")).Rabatt)
+        Assert.True(oListe.Find("MUE1", "A"))
+        Assert.Equal(2, oListe.Count)
+        Assert.Equal("K1", oListe.Item(1).Katalog)
+
+        Assert.True(oListe.Update(New Discount With {.RabattKey = "MUE1K1A", .AdrNrGes = "MUE1", .Katalog = "K1", .RabattGruppe = "A", .Rabatt = 15}))
+        Assert.Equal(15.0, oListe.Item(1).Rabatt)
+        Assert.Equal(15.0, m_oDb.Value("SELECT Rabatt FROM adrRabatte WHERE RabattKey = 'MUE1K1A'"))
+        m_oDb.Run("UPDATE adrRabatte SET Rabatt = 11 WHERE RabattKey = 'MUE1A'")
+        Assert.True(oListe.Refresh(0))
+        Assert.Equal(11.0, oListe.Item(0).Rabatt)
+        Assert.True(oListe.Delete(0))
+        Assert.Equal(1, oListe.Count)
+        Assert.Equal(0L, m_oDb.Value("SELECT COUNT(*) FROM adrRabatte WHERE RabattKey = 'MUE1A'"))
+
+        m_oDb.Run("UPDATE adrAdressen SET GenerellerNachlASs = 4, AusgenommeneKostenarten = '9' WHERE AdrNrGes = 'MUE1'")
+        Assert.True(oListe.RefreshGenerellerNachlass("MUE1"))
+        Assert.Equal(4.0, oListe.GenerellerNachlass)
+        Assert.Equal("9", oListe.AusgenommeneKostenarten)
+        Assert.True(oListe.FindGenerellerNachlass("MUE1"))
+        Assert.Equal(4.0, oListe.GenerellerNachlass)
+        Assert.False(oListe.FindGenerellerNachlass("XXX"))
+        Assert.Equal(0.0, oListe.GenerellerNachlass)
+    End Sub
+
     Public Sub Dispose() Implements IDisposable.Dispose
         m_oSrv.Dispose()
         m_oDb.Dispose()

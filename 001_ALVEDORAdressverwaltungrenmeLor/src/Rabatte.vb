@@ -89,6 +89,7 @@ Public Class Rabatte
     Public Sub NewRabatt()
 
         ReDim Preserve m_Rabatte(0)
+        If m_Rabatte(0) Is Nothing Then m_Rabatte(0) = New Discount
 
         With m_Rabatte(0)
             .AdrNrGes = ""
@@ -409,9 +410,8 @@ Public Class Rabatte
             bIsOpen = True
         End If
 
-        ' The address number and the group are joined with no separator and queried as one
-        ' discount key: "1000" and "A" give "1000A". The catalog is not part of this key.
-        If (Not m_oAdrSrv.SQL.QueryRabatt(sAdrNrGes + sRabattGruppe)) Then
+        ' Finds the discounts of this address and group in every catalog.
+        If (Not m_oAdrSrv.SQL.QueryRabatt(sAdrNrGes, sRabattGruppe)) Then
             If (Not bIsOpen) Then
                 m_oAdrSrv.SQL.rsRabatt = Nothing
                 m_oAdrSrv.SQL.dbAdressen.CloseDatabase()
@@ -534,8 +534,7 @@ Public Class Rabatte
             Case enuSearchType.SearchDatabase
 
                 If (m_oAdrSrv.SQL.dbAdressen Is Nothing) Then
-                    bIsOpen = m_oAdrSrv.SQL.dbOpenAdress
-                    If (Not bIsOpen) Then
+                    If (Not m_oAdrSrv.SQL.dbOpenAdress) Then
                         Exit Function
                     End If
                 Else
@@ -618,6 +617,7 @@ Public Class Rabatte
             ' nIndex is reused as the loop variable; it is passed ByVal, so the caller's value
             ' does not change. Rows are read in recordset order, with one MoveNext per entry.
             For nIndex = nFrom To nTo
+                If m_Rabatte(nIndex) Is Nothing Then m_Rabatte(nIndex) = New Discount
                 With m_Rabatte(nIndex)
                     .AdrNrGes = RS.Field("AdrNrGes")
                     .RabattKey = RS.Field("RabattKey")

@@ -127,6 +127,42 @@ Partial Friend Class clsSQL
 
     End Function
 
+    ''' <summary>
+    ''' Loads the discounts of one address and discount group, of every catalogue, into rsRabatt.
+    ''' </summary>
+    Friend Function QueryRabatt(ByVal sAdrNrGes As String, ByVal sRabattGruppe As String) As Boolean
+
+        Dim nRet As Short
+
+        Try
+
+            If rsRabatt Is Nothing Then rsRabatt = New clsConnRS
+            rsRabatt.Database = dbAdressen
+
+            rsRabatt.SQL("SELECT AdrNrGes, RabattKey, Rabatt, RabattGruppe, Katalog FROM adrRabatte" & _
+                         " WHERE AdrNrGes = ? AND RabattGruppe = ? ORDER BY RabattKey ", "GetRabattGruppe", nRet, 1, sAdrNrGes, sRabattGruppe)
+
+            If nRet Then
+
+                modErrorLog.ErrorLog(Err.GetException(), "Fehler beim Abfragen der Rabatte zur Adresse '" & sAdrNrGes & "' und Rabattgruppe '" & sRabattGruppe & "'!", modErrorLog.enuLogType.Full, AddressServer.nErrorMessageType, MessageBoxIcon.Exclamation, clsBnNETInit.LoginInfo, modMain.APP_NAME, AddressService.sLogFile)
+
+                QueryRabatt = False
+                Exit Function
+
+            End If
+
+            QueryRabatt = True
+
+        Catch ex As Exception
+
+            modErrorLog.ErrorLog(ex, "Fehler beim Abfragen der Rabatte zur Adresse '" & sAdrNrGes & "' und Rabattgruppe '" & sRabattGruppe & "'!", modErrorLog.enuLogType.Full, AddressServer.nErrorMessageType, MessageBoxIcon.Exclamation, clsBnNETInit.LoginInfo, modMain.APP_NAME, AddressService.sLogFile)
+
+            QueryRabatt = False
+
+        End Try
+
+    End Function
+
 	''' <summary>
 	''' Loads all discounts of one address into rsRabatte, sorted by key.
 	''' </summary>
