@@ -303,6 +303,8 @@ Public Class AddressListTests
         Assert.Equal(nEva, oListe(0).AnsprechpartnerID)
         Assert.Equal(0L, m_oDb.Value("SELECT COUNT(*) FROM adrAnsprechpartner WHERE AnsprechpartnerId = " & nHans))
         Assert.Equal(0L, m_oDb.Value("SELECT COUNT(*) FROM adrKontakte"))
+        Assert.True(New Ansprechpartnern(m_oSrv).Delete(nEva))
+        Assert.Equal(1L, m_oDb.Value("SELECT COUNT(*) FROM adrAnsprechpartner"))
     End Sub
 
     <Fact>
@@ -349,6 +351,100 @@ Public Class AddressListTests
         Assert.Equal(4.0, oListe.GenerellerNachlass)
         Assert.False(oListe.FindGenerellerNachlass("XXX"))
         Assert.Equal(0.0, oListe.GenerellerNachlass)
+    End Sub
+
+    <Fact>
+    Public Sub SpecialFactorList()
+        Dim oListe As New SonderFaktoren()
+        oListe.AdressServer = m_oSrv
+        oListe.NewSonderFaktor()
+        With oListe.Item(0)
+            .AdrNrGes = "MUE1"
+            .KostenArt = 3
+            .SonderFaktor = 1.25
+            .Material = 1
+        End With
+        Assert.Equal("MUE1_3", oListe.Add(oListe.Item(0)))
+        Assert.Equal("MUE1_7", oListe.Add(New SpecialFactor With {.AdrNrGes = "MUE1", .KostenArt = 7, .SonderFaktor = 0.9, .Lohn = 1}))
+        Assert.Equal("SCH1_3", oListe.Add(New SpecialFactor With {.AdrNrGes = "SCH1", .KostenArt = 3, .SonderFaktor = 2}))
+        Assert.Equal(2, oListe.IndexFromKey("MUE1_7"))
+        Assert.Equal("MUE1_7", oListe.Exists("mue1", "7", enuSearchType.SearchArray))
+        Assert.Equal("SCH1_3", oListe.Exists("SCH1", "3", enuSearchType.SearchDatabase))
+        Assert.Equal("", oListe.Exists("SCH1", "7", enuSearchType.SearchDatabase))
+
+        Assert.True(oListe.Find("MUE1"))
+        Assert.Equal(2, oListe.Count)
+        Assert.Equal(1.25, oListe.Item(0).SonderFaktor)
+        Assert.Equal(1, oListe.Item(1).Lohn)
+        Assert.True(oListe.Update(New SpecialFactor With {.SonderFaktorKey = "MUE1_7", .AdrNrGes = "MUE1", .KostenArt = 7, .SonderFaktor = 0.8, .Material = 1, .Lohn = 1}))
+        Assert.Equal(0.8, oListe.Item(1).SonderFaktor)
+        Assert.Equal(1L, m_oDb.Value("SELECT Material FROM adrSonderFaktoren WHERE SonderFaktorKey = 'MUE1_7'"))
+        m_oDb.Run("UPDATE adrSonderFaktoren SET SonderFaktor = 1.5 WHERE SonderFaktorKey = 'MUE1_3'")
+        Assert.True(oListe.Refresh(0))
+        Assert.Equal(1.5, oListe.Item(0).SonderFaktor)
+        Assert.True(oListe.Delete(0))
+        Assert.Equal(1, oListe.Count)
+        Assert.Equal("MUE1_7", oListe.Item(0).SonderFaktorKey)
+        Assert.Equal(0L, m_oDb.Value("SELECT COUNT(*) FROM adrSonderFaktoren WHERE SonderFaktorKey = 'MUE1_3'"))
+        Assert.True(oListe.Delete("MUE1"))
+        Assert.Equal(1L, m_oDb.Value("SELECT COUNT(*) FROM adrSonderFaktoren"))
+    End Sub
+
+    <Fact>
+    Public Sub DistributionLists()
+        Dim oListen As New Verteilern(m_oSrv)
+        oListen.NewVerteiler()
+        oListen(0).Verteiler = "Weihnachtskarten"
+        Assert.Equal(1, oListen.Add(oListen(0)))
+        Assert.Equal(2, oListen.Add(New AddressDistributor With {.Verteiler = "Newsletter"}))
+        Assert.Equal(3, oListen.Add(New AddressDistributor With {.Verteiler = "Messe"}))
+        Assert.Equal(2, oListen.Exists("NEWSLETTER", enuSearchType.SearchArray))
+        Assert.Equal(3, oListen.Exists("Messe", enuSearchType.SearchDatabase))
+        Assert.Equal(-1, oListen.Exists("Ostern", enuSearchType.SearchDatabase))
+        Assert.True(oListen.Find())
+        Assert.Equal(3, oListen.Count)
+        Assert.Equal("Messe", oListen(0).Verteiler)
+        Assert.Equal(2, oListen.IndexFromId(1))
+        Assert.True(oListen.Update(New AddressDistributor With {.VerteilerID = 3, .Verteiler = "Messe 2027"}))
+        Assert.Equal("Messe 2027", oListen(0).Verteiler)
+        m_oDb.Run("UPDATE adrVerteiler SET Verteiler = 'Hausmesse' WHERE VerteilerID = 3")
+        Assert.True(oListen.Refresh(0))
+        Assert.Equal("Hausmesse", oListen(0).Verteiler)
+        Assert.True(oListen.Find(2))
+        Assert.Equal("Newsletter", oListen(0).Verteiler)
+
+        Dim oZuordnungen As New AdressVerteilern()
+        oZuordnungen.AdressServer = m_oSrv
+        For Each oPaar In {("MUE1", 1), ("MUE1", 2), ("SCH1", 2)}
+            Dim oNeu As New AdressVerteiler(m_oSrv) With {.AdrNrGes = oPaar.Item1}
+            Assert.True(oNeu.Verteiler.Find(oPaar.Item2))
+            Assert.True(oZuordnungen.Add(oNeu))
+        Next
+        Assert.Equal("MUE1000002", oZuordnungen.Item(1).AdressVerteilerKey)
+        Assert.True(oZuordnungen.Exists("mue1", 2, enuSearchType.SearchArray))
+        Assert.True(oZuordnungen.Exists("SCH1", 2, enuSearchType.SearchDatabase))
+        Assert.False(oZuordnungen.Exists("SCH1", 1, enuSearchType.SearchDatabase))
+
+        Assert.True(oZuordnungen.Find(2))
+        Assert.Equal(2, oZuordnungen.Count)
+        Assert.Equal("Newsletter", oZuordnungen.Item(1).Verteiler(0).Verteiler)
+        Assert.True(oZuordnungen.Find("MUE1"))
+        Assert.Equal(2, oZuordnungen.Count)
+        Assert.Equal(1, oZuordnungen.Item(0).Verteiler(0).VerteilerID)
+        Assert.True(oZuordnungen.Delete("MUE1", 1))
+        Assert.Equal(1, oZuordnungen.Count)
+        Assert.Equal(2, oZuordnungen.Item(0).Verteiler(0).VerteilerID)
+        Assert.True(oZuordnungen.Delete("SCH1", 2))
+        Assert.Equal(1, oZuordnungen.Count)
+        Assert.True(New AdressVerteilern(m_oSrv).Delete("MUE1", 2))
+        Assert.Equal(0L, m_oDb.Value("SELECT COUNT(*) FROM adrAdressVerteiler"))
+        Assert.True(oZuordnungen.Delete("MUE1"))
+        Assert.Equal(0, oZuordnungen.Count)
+
+        Assert.True(oListen.Find())
+        Assert.True(oListen.Delete(oListen.IndexFromId(3)))
+        Assert.Equal(2, oListen.Count)
+        Assert.Equal(0L, m_oDb.Value("SELECT COUNT(*) FROM adrVerteiler WHERE VerteilerID = 3"))
     End Sub
 
     Public Sub Dispose() Implements IDisposable.Dispose

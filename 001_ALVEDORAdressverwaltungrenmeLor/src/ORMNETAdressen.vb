@@ -127,6 +127,8 @@ Public Class Ansprechpartnern
             For i = 0 To m_nCount - 1
                 If m_Ansprechpartner(i).AnsprechpartnerID = AnsprechpartnerId Then Exit For
             Next
+            ' A person who is not in the list leaves the list as it is.
+            If i = m_nCount Then Return True
 
             ' Shifts the following entries down by one. Example: with 4 entries and a hit at
             ' index 1, entries 2 and 3 move to 1 and 2, and the upper bound becomes 2.

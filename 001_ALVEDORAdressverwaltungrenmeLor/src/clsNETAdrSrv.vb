@@ -301,7 +301,7 @@ Public Class AdressVerteilern
             bDbOpen = True
         End If
 
-        Dim nIndex As Integer
+        Dim nIndex As Integer = -1
 
         If Not m_oAdrSrv.SQL.DeleteAdressVerteiler(sAdrNrGes, nVerteilerId) Then
 
@@ -322,14 +322,17 @@ Public Class AdressVerteilern
             End If
         Next nCount
 
-        ' Later entries move down one slot to close the gap left by the deleted entry.
-        For nCount = nIndex To m_nCount - 2
-            m_AdressVerteiler(nCount) = m_AdressVerteiler(nCount + 1)
-        Next
+        ' Later entries move down one slot to close the gap left by the deleted entry. A link
+        ' that is not in the list leaves the list as it is.
+        If nIndex > -1 Then
+            For nCount = nIndex To m_nCount - 2
+                m_AdressVerteiler(nCount) = m_AdressVerteiler(nCount + 1)
+            Next
 
-        m_nCount -= 1
-        ' When the count drops to zero, a bound of -1 leaves an empty array.
-        ReDim Preserve m_AdressVerteiler(m_nCount - 1)
+            m_nCount -= 1
+            ' When the count drops to zero, a bound of -1 leaves an empty array.
+            ReDim Preserve m_AdressVerteiler(m_nCount - 1)
+        End If
 
         If Not bDbOpen Then
             m_oAdrSrv.SQL.dbAdressen.CloseDatabase()
