@@ -416,11 +416,11 @@ Public Class frmTerminverschieben
             tconnrs.Field("TerminVonAlt") = TerminALT.TerminVon
             tconnrs.Field("TerminBisAlt") = TerminALT.TerminBis
 
-            tconnrs.Field("TerminVonNeu") = Me.jsccStartTime.Value
-            tconnrs.Field("TerminBisNeu") = Me.jsccEndTime.Value
+            tconnrs.Field("TerminVonNeu") = Me.jsccStartDate.Value
+            tconnrs.Field("TerminBisNeu") = Me.jsccEndDate.Value
             ' The caller sees the moved times through TerminALT after the dialog closes.
-            TerminALT.TerminVon = CDate(Me.jsccStartTime.Value)
-            TerminALT.TerminBis = CDate(Me.jsccEndTime.Value)
+            TerminALT.TerminVon = CDate(Me.jsccStartDate.Value)
+            TerminALT.TerminBis = CDate(Me.jsccEndDate.Value)
             tconnrs.Field("Beschreibung") = Me.txtInterneBemerkung.Text
             tconnrs.Field("MMSync") = 0
 
