@@ -22,6 +22,7 @@ Namespace ALVEDOR.Basics.bnNETDbConn
         Public Sub OpenDatabase(ByVal sPath As String, ByRef nError As Short, Optional ByVal bReadOnly As Boolean = False, Optional ByVal sUser As String = "", Optional ByVal sPassword As String = "")
             CloseDatabase()
             nError = 0
+            Dim oFailure As Exception = Nothing
             Try
                 Dim sFile As String = FilePath(sPath)
                 If Not IO.File.Exists(sFile) Then Throw New IO.FileNotFoundException("Datenbank nicht gefunden", sFile)
@@ -34,7 +35,10 @@ Namespace ALVEDOR.Basics.bnNETDbConn
             Catch ex As Exception
                 Connection = Nothing
                 nError = 1
+                oFailure = ex
             End Try
+            ' The failure stays pending in Err for the callers' Err.GetException, as in clsConnRS.SQL.
+            If oFailure IsNot Nothing Then Microsoft.VisualBasic.CompilerServices.ProjectData.SetProjectError(oFailure)
         End Sub
 
         Friend Shared Function FilePath(ByVal sPath As String) As String

@@ -49,6 +49,7 @@ Namespace ALVEDOR.Basics.bnNETDbConn
         ''' <summary>The same, with the values of the statement's ? placeholders in order.</summary>
         Public Sub SQL(ByVal sSQL As String, ByVal sName As String, ByRef nError As Short, ByVal nMode As Integer, ByVal ParamArray aValues() As Object)
             nError = 0
+            Dim oFailure As Exception = Nothing
             m_Names.Clear() : m_BaseTables.Clear() : m_BaseColumns.Clear() : m_Rows.Clear()
             m_nPos = 0 : m_nMode = enuMode.None : m_Changed.Clear()
             m_sTable = BaseTable(sSQL)
@@ -78,7 +79,11 @@ Namespace ALVEDOR.Basics.bnNETDbConn
             Catch ex As Exception
                 m_Rows.Clear()
                 nError = 1
+                oFailure = ex
             End Try
+            ' As in the framework the failure stays pending in Err, where the callers read it with
+            ' Err.GetException (a Catch block clears Err when it ends).
+            If oFailure IsNot Nothing Then Microsoft.VisualBasic.CompilerServices.ProjectData.SetProjectError(oFailure)
         End Sub
 
         Private Shared Function BaseTable(ByVal sSQL As String) As String

@@ -38,6 +38,9 @@ Partial Public Class Adressen
             ElseIf sVIS.ToUpper = "SYSKAOFCK" Then
                 'Ist SYSKA-Version
                 _currentIndex = 2
+            ElseIf sVIS.ToUpper = "SYSKAEURO" Then
+                'Ist SYSKAEuro-Version
+                _currentIndex = 3
             Else
                 ' Any other accounting system means no transfer; the transfer runs only for
                 ' positive values.
@@ -168,7 +171,7 @@ Partial Public Class Adressen
             If Not Me.Add(oNewAddress, enuAddressSave.AddressOnly, bTextRech) Then Return False
 
             sFunction = "Neue Adresse an FiBu übertragen"
-            ' Only VIS (1) and SYSKA (2) are set above, so any other setting skips the transfer.
+            ' Only VIS (1), SYSKA (2) and SYSKAEuro (3) are set above; other settings skip the transfer.
             If _currentIndex > 0 Then
                 If Not Address2VIS(oNewAddress, 1, _addressService.oFilePath.GetDBPfad(DBArten.IZ)) Then Return False
             End If
@@ -283,6 +286,9 @@ Partial Public Class Adressen
             ElseIf sVIS.ToUpper = "SYSKAOFCK" Then
                 'Ist SYSKA-Version
                 _currentIndex = 2
+            ElseIf sVIS.ToUpper = "SYSKAEURO" Then
+                'Ist SYSKAEuro-Version
+                _currentIndex = 3
             Else
                 ' Any other accounting system means no transfer; the transfer runs only for
                 ' positive values.

@@ -124,7 +124,7 @@ Partial Public Class Adressen
 
                 If .OrtPstf(0).Ort <> "" Then
                     sWhereA = CStr(IIf(sWhere = "", "WHERE ", sAndOr & " "))
-                    sWhere = sWhere & sWhereA & "adrOrtePstf.OrtPstf LIKE '%" & EscapeSqlLiteral(.OrtPstf(0).Ort) & "%' "
+                    sWhere = sWhere & sWhereA & "adrOrtePstf.Ort LIKE '%" & EscapeSqlLiteral(.OrtPstf(0).Ort) & "%' "
                 End If
 
                 If .UmsatzSteuerID <> "" Then
@@ -372,8 +372,12 @@ Partial Public Class Adressen
             End With
 
             ' With no criterion filled in, no query runs and the address list stays as prepared
-            ' above.
+            ' above; a connection opened here is closed again.
             If sWhere = "" Then
+                If bAdressenOpen = False Then
+                    _addressService.SQL.dbAdressen.CloseDatabase()
+                    _addressService.SQL.dbAdressen = Nothing
+                End If
                 Return True
             End If
 

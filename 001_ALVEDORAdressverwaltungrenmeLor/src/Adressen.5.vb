@@ -91,7 +91,7 @@ Partial Public Class Adressen
         ' A distribution-list filter refers to adrVerteiler, so that case runs through the
         ' separate Verteiler query.
         If sVerteiler = "" Then
-            If Not _addressService.SQL.QueryAdressen2Print(sWhere, sOrderBy) Then
+            If Not _addressService.SQL.QueryAdressen2Print(sWhere, sOrderBy, nAddressRange) Then
                 If Not bDbOpen Then
                     _addressService.SQL.rsAdressen = Nothing
                     _addressService.SQL.dbAdressen.CloseDatabase()
@@ -100,7 +100,7 @@ Partial Public Class Adressen
                 Return False
             End If
         Else
-            If Not _addressService.SQL.QueryAdressen2PrintVerteiler(sWhere, sOrderBy) Then
+            If Not _addressService.SQL.QueryAdressen2PrintVerteiler(sWhere, sOrderBy, nAddressRange) Then
                 If Not bDbOpen Then
                     _addressService.SQL.rsAdressen = Nothing
                     _addressService.SQL.dbAdressen.CloseDatabase()

@@ -356,6 +356,7 @@ Partial Public Class Adressen
         ' becomes 0.
         m_Adressen = oNew
         m_nCount = nNew
+        Return True
     End Function
 
     Public Function SaveInfoText(ByVal nAdressIndex As Integer, ByVal sInfoText As String, ByVal sUser As String, ByVal dtDate As Date) As Boolean
@@ -505,10 +506,10 @@ Partial Public Class Adressen
                     'Adresse noch nicht im Array enthalten...
                     NewAdresse(n)
                     AdressDataFromRecordset(RS, m_Adressen(n), nAddressRange)
-
-                    'RecordSet normal weiterbewegen
-                    RS.MoveNext(1)
                 End If
+
+                'RecordSet normal weiterbewegen
+                RS.MoveNext(1)
                 '-- ++ Doppelte Adressen im RS ignorieren (via m_Adressen)
             Next
 

@@ -167,7 +167,7 @@ Partial Friend Class clsSQL
             rsAdressen.Database = dbAdressen
 
             Dim sSQL As String = "SELECT " & GetFields(AdressRange) & "FROM " & GetTables(AdressRange)
-            sSQL &= "WHERE adrAdressen.AdrNrGes LIKE '" & SQLReplace(sAdrNrA) & "%' ORDER BY adrAdressen.AdrNrA, adrAdressen.AdrNrN"
+            sSQL &= "WHERE adrAdressen.AdrNrGes LIKE '" & sAdrNrA & "%' ORDER BY adrAdressen.AdrNrA, adrAdressen.AdrNrN"
 
             sSQL = FormatiereAbfrageDatenbankübergreifend(rsAdressen, sSQL)
             rsAdressen.SQL(sSQL, "GetAdressen", nError, 1)
@@ -259,7 +259,7 @@ Partial Friend Class clsSQL
 
     End Function
 
-    Friend Function QueryAdressen2Print(ByVal sWhere As String, ByVal sOrderBy As String) As Boolean
+    Friend Function QueryAdressen2Print(ByVal sWhere As String, ByVal sOrderBy As String, ByVal AdressRange As Adressen.enuAddressRange) As Boolean
 
         Dim nError As Short
 
@@ -267,10 +267,7 @@ Partial Friend Class clsSQL
             If rsAdressen Is Nothing Then rsAdressen = New clsConnRS
             rsAdressen.Database = dbAdressen
 
-            Dim sSQL As String = "SELECT adrAdressen.AdressArt, adrAdressen.AdrNrGes, adrAdressen.AdrNrA, adrAdressen.AdrNrN " & _
-                                 "FROM adrSelekts AS adrSelekts1 INNER JOIN (adrOrte INNER JOIN (adrAdressen INNER JOIN adrSelekts " & _
-                                 "AS adrSelekts2 ON adrAdressen.Selekt2 = adrSelekts2.SelektID) ON adrOrte.OrtID = adrAdressen.Ort) " & _
-                                 "ON adrSelekts1.SelektID = adrAdressen.Selekt1 " & sWhere & " " & sOrderBy
+            Dim sSQL As String = "SELECT " & GetFields(AdressRange) & "FROM " & GetTables(Adressen.enuAddressRange.AddressFull) & sWhere & " " & sOrderBy
             rsAdressen.SQL(sSQL, "GetAdressen2Print", nError, 1)
             If nError Then
 
@@ -293,7 +290,7 @@ Partial Friend Class clsSQL
 
     End Function
 
-    Friend Function QueryAdressen2PrintVerteiler(ByVal sWhere As String, ByVal sOrderBy As String) As Boolean
+    Friend Function QueryAdressen2PrintVerteiler(ByVal sWhere As String, ByVal sOrderBy As String, ByVal AdressRange As Adressen.enuAddressRange) As Boolean
 
         Dim nError As Short
 
@@ -301,10 +298,7 @@ Partial Friend Class clsSQL
             If rsAdressen Is Nothing Then rsAdressen = New clsConnRS
             rsAdressen.Database = dbAdressen
 
-            Dim sSQL As String = "SELECT adrAdressen.AdressArt, adrAdressen.AdrNrGes, adrAdressen.AdrNrA, adrAdressen.AdrNrN " & _
-                                 "FROM (adrSelekts AS adrSelekts1 INNER JOIN (adrOrte INNER JOIN (adrAdressen INNER JOIN adrSelekts " & _
-                                 "AS adrSelekts2 ON adrAdressen.Selekt2 = adrSelekts2.SelektID) ON adrOrte.OrtID = adrAdressen.Ort) " & _
-                                 "ON adrSelekts1.SelektID = adrAdressen.Selekt1) " & _
+            Dim sSQL As String = "SELECT " & GetFields(AdressRange) & "FROM " & GetTables(Adressen.enuAddressRange.AddressFull) & _
                                  "LEFT JOIN (adrVerteiler RIGHT JOIN adrAdressVerteiler ON adrVerteiler.VerteilerId = adrAdressVerteiler.VerteilerId) " & _
                                  "ON adrAdressen.AdrNrGes = adrAdressVerteiler.AdrNrGes " & sWhere & " " & sOrderBy
             rsAdressen.SQL(sSQL, "GetAdressen2PrintVerteiler", nError, 1)
