@@ -28,7 +28,7 @@ Namespace ALVEDOR.Basics.bnNETDbConn
                 Connection = New SqliteConnection("Data Source=" & sFile & ";Version=3;FailIfMissing=True")
                 Connection.Open()
                 Using cmd As SqliteCommand = Connection.CreateCommand()
-                    cmd.CommandText = "PRAGMA journal_mode=WAL; PRAGMA busy_timeout=5000"
+                    cmd.CommandText = "PRAGMA busy_timeout=5000"
                     cmd.ExecuteNonQuery()
                 End Using
             Catch ex As Exception
