@@ -125,18 +125,18 @@ Partial Public Class clsTermine
             End If
         ElseIf Status <> "" And BStatus <> "" Then
             If Typ = "" And BTyp = "" Then
-                sql = "select * from MontStrgTermine where [BStatus] in (" & _
+                sql = "select * from MontStrgTermine where ([BStatus] in (" & _
                     BStatus & ") or [Status] in (" & Status & _
-                    ") and ((TerminVon >= " & fdate & _
+                    ")) and ((TerminVon >= " & fdate & _
                     " and TerminBis <= " & ldate & ") or (TerminVon <= " & fdate & _
                     " and TerminBis >= " & ldate & ") or (Terminvon <= " & fdate & _
                     " and TerminBis >= " & fdate & ") or (Terminvon <= " & ldate & _
                     " and TerminBis >= " & ldate & ")) ORDER BY TerminID;"
             ElseIf Typ <> "" Then
                 sql = "select * from MontStrgTermine where Typ = '" & Typ & _
-                    "' and [Status] in (" & Status & _
+                    "' and ([Status] in (" & Status & _
                     ") or[BStatus] in (" & BStatus & _
-                    ") and ((TerminVon >= " & fdate & _
+                    ")) and ((TerminVon >= " & fdate & _
                     " and TerminBis <= " & ldate & ") or (TerminVon <= " & fdate & _
                     " and TerminBis >= " & ldate & ") or (Terminvon <= " & fdate & _
                     " and TerminBis >= " & fdate & ") or (Terminvon <= " & ldate & _
@@ -144,9 +144,9 @@ Partial Public Class clsTermine
             End If
             If BTyp <> "" Then
                 sql = "select * from MontStrgTermine where BTyp = " & BTyp & _
-                    " and [Status] in (" & Status & _
+                    " and ([Status] in (" & Status & _
                     ") or [BStatus] in (" & BStatus & _
-                    ") and ((TerminVon >= " & fdate & _
+                    ")) and ((TerminVon >= " & fdate & _
                     " and TerminBis <= " & ldate & ") or (TerminVon <= " & fdate & _
                     " and TerminBis >= " & ldate & ") or (Terminvon <= " & fdate & _
                     " and TerminBis >= " & fdate & ") or (Terminvon <= " & ldate & _

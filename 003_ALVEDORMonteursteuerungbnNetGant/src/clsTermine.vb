@@ -177,7 +177,7 @@ Partial Public Class clsTermine
         sDatSQL2 = "#" & Format(LastDate, "MM") & "/" & Format(LastDate, "dd") & "/" & Format(LastDate, "yyyy") & "#"
 
 
-        sSQL = "select * from MontStrgTermine ORDER BY TerminID;"
+        sSQL = "select * from MontStrgTermine where ((TerminVon >= " & sDatSQL1 & " and TerminBis <= " & sDatSQL2 & ") or (TerminVon <= " & sDatSQL1 & " and TerminBis >= " & sDatSQL2 & ") or (Terminvon <= " & sDatSQL1 & " and TerminBis >= " & sDatSQL1 & ") or (Terminvon <= " & sDatSQL2 & " and TerminBis >= " & sDatSQL2 & ")) ORDER BY TerminID;"
 
         dbaddnew = New clsConnDB
         With New ALVEDOR.Basics.bnNETDBConnect.DBConnect
