@@ -107,7 +107,7 @@ Partial Public Class clsTermine
     ''' <summary>
     ''' Looks up the PersonalNr for a BenutzerID and passes it back through sPersNr. An empty code
     ''' returns before any database access. If no row is found, sPersNr keeps the value the caller
-    ''' passed in.
+    ''' passed in, and the result is False.
     ''' </summary>
     Public Function GetKorrBenutzer(ByRef benutzerkuerzel As String, ByRef sPersNr As String) As Boolean
         Dim errorStr As String = ""
@@ -171,6 +171,7 @@ Partial Public Class clsTermine
             ' Only the first matching row is used. If several staff records share the code, only
             ' the first row's number is returned.
             sPersNr = rs.Field("PersonalNr")
+            GetKorrBenutzer = True
             rs.MoveNext(1)
         End If
         rs = Nothing
