@@ -488,7 +488,7 @@ Public Class clsTermin
                     SollZeit = -1
                 End If
 
-                SollZeit = mvar_blnSollZeit
+                mvar_blnSollZeit = SollZeit
             End If
 
         End Get
@@ -566,7 +566,7 @@ Public Class clsTermin
                             olst = New clsSollRAZermitteln()
                             strErr = ""
                             olst.Init(AppPath, LoginInfo, BenutztEigeneGrdDaten)
-                            olst.ermittleRAZ(Me.TerminVon, Me.TerminBis, _PersNr, iraz, strErr)
+                            olst.ermittleRAZ(lrs.Field("TerminVon"), lrs.Field("TerminBis"), _PersNr, iraz, strErr)
                             sReturn = sReturn + iraz
                             ' The field is overwritten on every read, so it only holds the sum
                             ' from the last read.
@@ -669,7 +669,7 @@ Public Class clsTermin
                             olst = New clsSollRAZermitteln()
                             strErr = ""
                             olst.Init(AppPath, LoginInfo, BenutztEigeneGrdDaten)
-                            olst.ermittleRAZ(Me.TerminVon, Me.TerminBis, _PersNr, iraz, strErr)
+                            olst.ermittleRAZ(lrs.Field("TerminVon"), lrs.Field("TerminBis"), _PersNr, iraz, strErr)
                             sReturn = sReturn + iraz
                             mvar_blnIstZeitAktuell = sReturn
                             ' Reset after each add so a value left from one fitter is never added
