@@ -98,7 +98,7 @@ Imports System.IO
         If Not bohneMSGBoxenService Then
             ' Once the ini key sets ohneMSGBoxen, it stays True on this instance, because the
             ' reset to False below is only reached inside the check.
-            If IniRead("Monteursteuerung", "ohneTerminUeberschneidung", "", AppPath & "bncontrl.ini") = "1" Then
+            If IniRead("Monteursteuerung", "ohneTerminUeberschneidung", "", AppPath & "bnContrl.ini") = "1" Then
                 ohneMSGBoxen = True
             End If
             If Not ohneMSGBoxen Then
@@ -234,7 +234,7 @@ nextTransaction:
         bNoMessages = bohneMSGBoxenService
         If Not bohneMSGBoxenService Then
             addNew = False
-            If IniRead("Monteursteuerung", "ohneTerminUeberschneidung", "", AppPath & "bncontrl.ini") = "1" Then
+            If IniRead("Monteursteuerung", "ohneTerminUeberschneidung", "", AppPath & "bnContrl.ini") = "1" Then
                 ohneMSGBoxen = True
             End If
             If Not ohneMSGBoxen Then
@@ -427,7 +427,7 @@ adNewUDR:
         If Not bohneMSGBoxenService Then
 
             Save = False
-            If IniRead("Monteursteuerung", "ohneTerminUeberschneidung", "", AppPath & "bncontrl.ini") = "1" Then
+            If IniRead("Monteursteuerung", "ohneTerminUeberschneidung", "", AppPath & "bnContrl.ini") = "1" Then
                 ohneMSGBoxen = True
             End If
             If Not ohneMSGBoxen Then
@@ -935,7 +935,7 @@ adNewUDR:
 
         '*** Prüfen auf Terminüberschreitungen ***
 
-        If IniRead("Monteursteuerung", "ohneTerminUeberschneidung", "", AppPath & "bncontrl.ini") = "1" Then
+        If IniRead("Monteursteuerung", "ohneTerminUeberschneidung", "", AppPath & "bnContrl.ini") = "1" Then
             ohneMSGBoxen = True
         End If
         If Not ohneMSGBoxen Then
@@ -994,8 +994,8 @@ adNewUDR:
         Dim sKey As String = TerminItemKey
         ' A non-numeric key is replaced by -1 so the SQL stays a numeric comparison.
         If Not IsNumeric(sKey) Then sKey = "-1"
-        ' The same key serves as appointment ID in the overlap check and RAZ, and as UserID here.
-        Dim strSQL As String = "Select * FROM MontStrgPers WHERE UserID = " & sKey & ";"
+        ' The same key serves as appointment ID in the overlap check and RAZ, and as row ID here.
+        Dim strSQL As String = "Select * FROM MontStrgPers WHERE ID = " & sKey & ";"
 
         Dim db As New ALVEDOR.Basics.bnNETDbConn.clsConnDB
         Dim db2 As New ALVEDOR.Basics.bnNETDBConnect.DBConnect
@@ -1037,7 +1037,7 @@ adNewUDR:
         bNoMessages = bohneMSGBoxenService
         If Not bohneMSGBoxenService Then
             Update = False
-            If IniRead("Monteursteuerung", "ohneTerminUeberschneidung", "", AppPath & "bncontrl.ini") = "1" Then
+            If IniRead("Monteursteuerung", "ohneTerminUeberschneidung", "", AppPath & "bnContrl.ini") = "1" Then
                 ohneMSGBoxen = True
             End If
             If Not ohneMSGBoxen Then
@@ -1201,10 +1201,8 @@ adNewUDR:
             StdSoll.ermittleRAZ(rs.Field("TerminVon"), rs.Field("TerminBis"), PersNR, sngRAZ, sErrorCode, sNoMSG)
 
             rs.Edit()
-            ' The computed time is added to the stored value, so each call adds it again. CInt
-            ' rounds the stored value first: 7.5 becomes 8, and with 2.25 computed the field
-            ' becomes 10.25.
-            rs.Field("RAZ") = (CInt(rs.Field("RAZ")) + sngRAZ)
+            ' The computed time is added to the stored value, so each call adds it again.
+            rs.Field("RAZ") = (CSng(rs.Field("RAZ")) + sngRAZ)
             rs.Update()
 
 
