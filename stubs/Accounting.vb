@@ -11,24 +11,17 @@ Namespace bn2VIS
     ''' <summary>The VIS accounting program. changeAdr's mode: 1 insert, 0 edit, -1 delete.</summary>
     <ComVisible(True), ProgId("bn2VIS.clsVarial")>
     Public Class clsVarial
-        Private ReadOnly m_oTrace As New AccountingTrace("bn2VIS.clsVarial")
+        Inherits AccountingProgram
 
-        Public Function init(ByVal sLoginInfo As String, ByVal bEigeneGrundDaten As Boolean, ByVal sAppPath As String, ByVal sParam As String) As Boolean
-            Return m_oTrace.Init(sLoginInfo, bEigeneGrundDaten, sAppPath, sParam)
-        End Function
+        Public Sub New()
+            MyBase.New("bn2VIS.clsVarial")
+        End Sub
 
         ''' <summary>Transfers the address sAdrNrGes of the database sDBPath; True = done.</summary>
         Public Function changeAdr(ByVal sAdrNrGes As String, ByVal sDBPath As String, ByVal nMode As Integer) As Boolean
-            m_oTrace.Write("changeAdr", AccountingTrace.Text(sAdrNrGes), AccountingTrace.Text(sDBPath),
-                           nMode & AccountingTrace.Meaning(nMode, "1=Neuanlage", "0=Änderung", "-1=Löschen"))
+            Write("changeAdr", Text(sAdrNrGes), Text(sDBPath), nMode & Meaning(nMode, "1=Neuanlage", "0=Änderung", "-1=Löschen"))
             Return True
         End Function
-
-        ''' <summary>Shows the open items of an account (nMode 1 debtor, 2 creditor).</summary>
-        Public Sub showOPs(ByVal sKontoNr As String, ByVal sParam1 As String, ByVal nMode As Integer, ByVal sParam2 As String)
-            m_oTrace.Write("showOPs", AccountingTrace.Text(sKontoNr), AccountingTrace.Text(sParam1),
-                           nMode & AccountingTrace.Meaning(nMode, "1=Debitor", "2=Kreditor"), AccountingTrace.Text(sParam2))
-        End Sub
     End Class
 
 End Namespace
@@ -38,32 +31,21 @@ Namespace bn2SYSKA
     ''' <summary>The SYSKA accounting program. changeAdress's mode: 1 insert, 2 edit, 3 delete.</summary>
     <ComVisible(True), ProgId("bn2SYSKA.clsSYSKA")>
     Public Class clsSYSKA
-        Private ReadOnly m_oTrace As AccountingTrace
+        Inherits AccountingProgram
 
         Public Sub New()
-            Me.New("bn2SYSKA.clsSYSKA")
+            MyBase.New("bn2SYSKA.clsSYSKA")
         End Sub
 
         Protected Sub New(ByVal sClass As String)
-            m_oTrace = New AccountingTrace(sClass)
+            MyBase.New(sClass)
         End Sub
-
-        Public Function init(ByVal sLoginInfo As String, ByVal bEigeneGrundDaten As Boolean, ByVal sAppPath As String, ByVal sParam As String) As Boolean
-            Return m_oTrace.Init(sLoginInfo, bEigeneGrundDaten, sAppPath, sParam)
-        End Function
 
         ''' <summary>Transfers an address object of part 001 (Adresse); True = done.</summary>
         Public Function changeAdress(ByVal oAdresse As Object, ByVal nMode As Integer) As Boolean
-            m_oTrace.Write("changeAdress", AccountingTrace.Address(oAdresse),
-                           nMode & AccountingTrace.Meaning(nMode, "1=Neuanlage", "2=Änderung", "3=Löschen"))
+            Write("changeAdress", Address(oAdresse), nMode & Meaning(nMode, "1=Neuanlage", "2=Änderung", "3=Löschen"))
             Return True
         End Function
-
-        ''' <summary>Shows the open items of an account (nMode 1 debtor, 2 creditor).</summary>
-        Public Sub showOPs(ByVal sKontoNr As String, ByVal sParam1 As String, ByVal nMode As Integer, ByVal sParam2 As String)
-            m_oTrace.Write("showOPs", AccountingTrace.Text(sKontoNr), AccountingTrace.Text(sParam1),
-                           nMode & AccountingTrace.Meaning(nMode, "1=Debitor", "2=Kreditor"), AccountingTrace.Text(sParam2))
-        End Sub
     End Class
 
     ''' <summary>The euro version of SYSKA: the same calls.</summary>
@@ -78,37 +60,45 @@ Namespace bn2SYSKA
 
 End Namespace
 
-''' <summary>The trace file of one accounting stand-in: AppPath (from init) &amp; "fibu.log".</summary>
-Friend NotInheritable Class AccountingTrace
+''' <summary>
+''' What every accounting program answers (init, showOPs), and its trace file: AppPath (from init) &amp;
+''' "fibu.log".
+''' </summary>
+Public MustInherit Class AccountingProgram
     Private ReadOnly m_sClass As String
     Private m_sAppPath As String = ""
 
-    Friend Sub New(ByVal sClass As String)
+    Protected Sub New(ByVal sClass As String)
         m_sClass = sClass
     End Sub
 
-    Friend Function Init(ByVal sLoginInfo As String, ByVal bEigeneGrundDaten As Boolean, ByVal sAppPath As String, ByVal sParam As String) As Boolean
+    Public Function init(ByVal sLoginInfo As String, ByVal bEigeneGrundDaten As Boolean, ByVal sAppPath As String, ByVal sParam As String) As Boolean
         m_sAppPath = If(sAppPath, "")
         Write("init", Text(sLoginInfo), bEigeneGrundDaten.ToString(), Text(sAppPath), Text(sParam))
         Return True
     End Function
 
+    ''' <summary>Shows the open items of an account (nMode 1 debtor, 2 creditor).</summary>
+    Public Sub showOPs(ByVal sKontoNr As String, ByVal sParam1 As String, ByVal nMode As Integer, ByVal sParam2 As String)
+        Write("showOPs", Text(sKontoNr), Text(sParam1), nMode & Meaning(nMode, "1=Debitor", "2=Kreditor"), Text(sParam2))
+    End Sub
+
     ''' <summary>Appends "time class.method(arguments)"; a backslash in AppPath is a folder separator.</summary>
-    Friend Sub Write(ByVal sMethod As String, ByVal ParamArray sArgs() As String)
+    Protected Sub Write(ByVal sMethod As String, ByVal ParamArray sArgs() As String)
         Dim sFile As String = (m_sAppPath & "fibu.log").Replace("\"c, Path.DirectorySeparatorChar)
         Dim sLine As String = Now.ToString("yyyy-MM-dd HH:mm:ss", CultureInfo.InvariantCulture) & " " &
                               m_sClass & "." & sMethod & "(" & String.Join(", ", sArgs) & ")"
-        SyncLock GetType(AccountingTrace)
+        SyncLock GetType(AccountingProgram)
             File.AppendAllText(sFile, sLine & Environment.NewLine)
         End SyncLock
     End Sub
 
-    Friend Shared Function Text(ByVal s As String) As String
+    Protected Shared Function Text(ByVal s As String) As String
         If s Is Nothing Then Return "Nothing"
         Return """" & s.Replace(vbTab, "\t").Replace(vbCr, "\r").Replace(vbLf, "\n") & """"
     End Function
 
-    Friend Shared Function Meaning(ByVal nMode As Integer, ByVal ParamArray sMeanings() As String) As String
+    Protected Shared Function Meaning(ByVal nMode As Integer, ByVal ParamArray sMeanings() As String) As String
         For Each s As String In sMeanings
             If s.StartsWith(nMode & "=", StringComparison.Ordinal) Then Return " (" & s.Substring(s.IndexOf("="c) + 1) & ")"
         Next
@@ -116,7 +106,7 @@ Friend NotInheritable Class AccountingTrace
     End Function
 
     ''' <summary>An address of part 001 as "Adresse AdrNrGes 'Name'" (its AddressNumberCombined and Name).</summary>
-    Friend Shared Function Address(ByVal oAdresse As Object) As String
+    Protected Shared Function Address(ByVal oAdresse As Object) As String
         If oAdresse Is Nothing Then Return "Nothing"
         Return "Adresse " & Member(oAdresse, "AddressNumberCombined") & " " & Member(oAdresse, "Name")
     End Function

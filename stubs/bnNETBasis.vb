@@ -16,10 +16,15 @@ Namespace ALVEDOR.Common.bnNETBasis
         ''' <summary>The user part of LoginInfo, after the TAB.</summary>
         Public Shared ReadOnly Property BenutzerID As String
             Get
-                Dim s() As String = If(LoginInfo, "").Split(ChrW(9))
-                Return s(s.Length - 1)
+                Return BenutzerIDOf(LoginInfo)
             End Get
         End Property
+
+        ''' <summary>The user part of a login ("Firma" TAB "Benutzer"), after the TAB.</summary>
+        Friend Shared Function BenutzerIDOf(ByVal sLoginInfo As String) As String
+            Dim s() As String = If(sLoginInfo, "").Split(ChrW(9))
+            Return s(s.Length - 1)
+        End Function
     End Class
 
 End Namespace
@@ -68,8 +73,7 @@ Namespace ALVEDOR.Basics.bnNETBasis
         End Sub
 
         Public Shared Function GetUserRights(ByVal nProgrammTeil As Integer) As Integer
-            Dim sUser() As String = s_sLoginInfo.Split(ChrW(9))
-            Dim sBenutzerID As String = sUser(sUser.Length - 1)
+            Dim sBenutzerID As String = ALVEDOR.Common.bnNETBasis.clsBnNETInit.BenutzerIDOf(s_sLoginInfo)
             If sBenutzerID = "ADMIN" OrElse sBenutzerID = "" Then Return 3
             Dim sRights As String = ""
             Dim oConnect As New DBConnect

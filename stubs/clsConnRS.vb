@@ -190,22 +190,16 @@ Namespace ALVEDOR.Basics.bnNETDbConn
         ''' <summary>Writes the new or edited row; errors are thrown.</summary>
         Public Sub Update()
             Dim oCols As Dictionary(Of String, String) = m_oDB.Columns(m_sTable)
-            Dim sSet As New List(Of String)
+            Dim sNames As New List(Of String)
+            Dim sValues As New List(Of String)
             Using cmd As SqliteCommand = m_oDB.Command("")
                 For Each i As Integer In m_Changed
                     Dim sCol As String = WriteColumn(i, oCols)
                     If sCol Is Nothing Then Continue For
                     cmd.Parameters.AddWithValue("@p" & i, DbValue(m_Rows(m_nPos)(i), oCols(sCol)))
-                    sSet.Add(sCol)
+                    sNames.Add("[" & sCol & "]") : sValues.Add("@p" & i)
                 Next
                 If m_nMode = enuMode.AddNew Then
-                    Dim sNames As New List(Of String)
-                    Dim sValues As New List(Of String)
-                    For Each i As Integer In m_Changed
-                        Dim sCol As String = WriteColumn(i, oCols)
-                        If sCol Is Nothing Then Continue For
-                        sNames.Add("[" & sCol & "]") : sValues.Add("@p" & i)
-                    Next
                     cmd.CommandText = If(sNames.Count = 0, "INSERT INTO [" & m_sTable & "] DEFAULT VALUES",
                         "INSERT INTO [" & m_sTable & "] (" & String.Join(", ", sNames) & ") VALUES (" & String.Join(", ", sValues) & ")")
                     cmd.ExecuteNonQuery()
@@ -219,11 +213,10 @@ Namespace ALVEDOR.Basics.bnNETDbConn
                             Next
                         End If
                     End Using
-                ElseIf m_nMode = enuMode.Edit AndAlso sSet.Count > 0 Then
+                ElseIf m_nMode = enuMode.Edit AndAlso sNames.Count > 0 Then
                     Dim sAssign As New List(Of String)
-                    For Each i As Integer In m_Changed
-                        Dim sCol As String = WriteColumn(i, oCols)
-                        If sCol IsNot Nothing Then sAssign.Add("[" & sCol & "] = @p" & i)
+                    For n As Integer = 0 To sNames.Count - 1
+                        sAssign.Add(sNames(n) & " = " & sValues(n))
                     Next
                     cmd.CommandText = "UPDATE [" & m_sTable & "] SET " & String.Join(", ", sAssign) & " WHERE " & KeyFilter(cmd, oCols)
                     cmd.ExecuteNonQuery()
@@ -254,9 +247,9 @@ Namespace ALVEDOR.Basics.bnNETDbConn
         End Function
 
         Private Function ColumnIndex(ByVal sColumn As String) As Integer
+            Dim oCols As Dictionary(Of String, String) = m_oDB.Columns(m_sTable)
             For i As Integer = 0 To m_Names.Count - 1
-                If WriteColumn(i, m_oDB.Columns(m_sTable)) IsNot Nothing AndAlso
-                   String.Equals(If(m_BaseColumns(i) = "", m_Names(i), m_BaseColumns(i)), sColumn, StringComparison.OrdinalIgnoreCase) Then Return i
+                If String.Equals(WriteColumn(i, oCols), sColumn, StringComparison.OrdinalIgnoreCase) Then Return i
             Next
             Return -1
         End Function

@@ -19,9 +19,8 @@ Public Class clsSMS
     ''' once the line is written, False if the trace file cannot be written.
     ''' </summary>
     Public Function SendSMS(ByVal bFlag As Boolean, ByVal sText As String, ByVal sEmpfaenger As String, ByVal sOptionen As String) As Boolean
-        Dim sUser() As String = m_sLoginInfo.Split(ChrW(9))
         Dim sLine As String = Now.ToString("yyyy-MM-dd HH:mm:ss") & vbTab & "SMS (" & bFlag.ToString() & ")" &
-            vbTab & "von " & sUser(sUser.Length - 1) & vbTab & "an " & If(sEmpfaenger, "") &
+            vbTab & "von " & ALVEDOR.Common.bnNETBasis.clsBnNETInit.BenutzerIDOf(m_sLoginInfo) & vbTab & "an " & If(sEmpfaenger, "") &
             vbTab & "Text: " & OneLine(sText) & vbTab & "Optionen: " & OneLine(sOptionen)
         Try
             File.AppendAllText((m_sAppPath & "sms.log").Replace("\"c, Path.DirectorySeparatorChar), sLine & Environment.NewLine)
