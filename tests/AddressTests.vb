@@ -240,6 +240,24 @@ Public Class AddressTests
     End Sub
 
     <Fact>
+    Public Sub SearchByAMainContactWithoutDigitsFindsOnlyItsAddress()
+        Dim oAdressen As New Adressen(m_oSrv)
+        For Each s As String In {"SCH|schulz@example.de|1", "KLE|info@klein.de|2"}
+            Dim p() As String = s.Split("|"c)
+            Dim o As Adresse = NeueAdresse(oAdressen, p(0), p(1), "Berlin")
+            o.Kontakte.NewKontakt(0)
+            o.Kontakte(0).KontaktArt = Contact.enuKontaktArt.Mail : o.Kontakte(0).Kontakt = p(1) : o.Kontakte(0).KontaktID = CInt(p(2))
+            o.Kontakt1(0).KontaktID = CInt(p(2))
+            Assert.True(oAdressen.Save(o, Adressen.enuAddressSave.AddressFull, False))
+        Next
+        Dim k As Adresse = Kriterien()
+        k.Kontakt1(0).Kontakt = "schulz"
+        Dim oListe As New Adressen(m_oSrv)
+        Assert.True(oListe.Search(k, Adressen.enuAddressRange.AddressFull))
+        Assert.Equal("SCH1", Nummern(oListe))
+    End Sub
+
+    <Fact>
     Public Sub PrintListSortAndRestrictionGiveTheAddresses()
         DreiAdressen()
         m_oDb.Run("INSERT INTO adrVerteiler VALUES (1, 'Weihnachtskarte'); INSERT INTO adrAdressVerteiler VALUES ('MUE2000001', 1, 'MUE2')")

@@ -217,7 +217,8 @@ Partial Friend Class clsSQL
 
     ''' <summary>
     ''' Looks up the KontaktIds whose Kontakt or TelNrN matches the input, where TelNrN is compared
-    ''' with the GetNum result. The ids go into rsKontakt1Id, ordered by KontaktId.
+    ''' with the GetNum result when the input holds a digit. The ids go into rsKontakt1Id, ordered
+    ''' by KontaktId.
     ''' </summary>
     Friend Function QueryKontakt1ID(sKontakt1 As String, nOperator As clsSQL.enuOperator) As Boolean
         Dim lRecordsAffected As Short
@@ -237,7 +238,7 @@ Partial Friend Class clsSQL
                         Dim sCase As String = IIf(sWhere.Length = 0, "WHERE ", "AND ").ToString()
                         sWhere = sWhere & sCase & "Kontakt = '" & sKontakt1.Replace("'", "''") & "' "
                         Dim sTelNrN As String = GetNum(sKontakt1)
-                        If sTelNrN.Length > 0 Then
+                        If sTelNrN <> "-1" Then
                             ' sWhere is always filled by this point, so this term always joins
                             ' with Or. A row qualifies by Kontakt alone or by the GetNum value
                             ' alone.
@@ -251,10 +252,9 @@ Partial Friend Class clsSQL
                         Dim sCase As String = IIf(sWhere.Length = 0, "WHERE ", "AND ").ToString()
                         sWhere = sWhere & sCase & "Kontakt LIKE '%" & sKontakt1.Replace("'", "''") & "%' "
                         Dim sTelNrN As String = GetNum(sKontakt1)
-                        If sTelNrN.Length > 0 Then
-                            ' Both terms are substring matches here. For example 'abc' gives
-                            ' Kontakt LIKE '%abc%', joined with Or to a TelNrN LIKE on the GetNum
-                            ' result.
+                        If sTelNrN <> "-1" Then
+                            ' Both terms are substring matches here. For example 'abc 1' gives
+                            ' Kontakt LIKE '%abc 1%', joined with Or to TelNrN LIKE '%1%'.
                             sCase = IIf(sWhere.Length = 0, "WHERE ", "Or ").ToString()
                             sWhere = sWhere & sCase & "TelNrN LIKE '%" & sTelNrN & "%' "
                         End If
@@ -307,7 +307,7 @@ Partial Friend Class clsSQL
                         Dim sCase As String = IIf(sWhere.Length = 0, "WHERE ", "AND ").ToString()
                         sWhere = sWhere & sCase & "Kontakt = '" & sKontakt2.Replace("'", "''") & "' "
                         Dim sTelNrN As String = GetNum(sKontakt2)
-                        If sTelNrN.Length > 0 Then
+                        If sTelNrN <> "-1" Then
                             sCase = IIf(sWhere.Length = 0, "WHERE ", "Or ").ToString()
                             sWhere = sWhere & sCase & "TelNrN = '" & sTelNrN & "' "
                         End If
@@ -318,7 +318,7 @@ Partial Friend Class clsSQL
                         Dim sCase As String = IIf(sWhere.Length = 0, "WHERE ", "AND ").ToString()
                         sWhere = sWhere & sCase & "Kontakt LIKE '%" & sKontakt2.Replace("'", "''") & "%' "
                         Dim sTelNrN As String = GetNum(sKontakt2)
-                        If sTelNrN.Length > 0 Then
+                        If sTelNrN <> "-1" Then
                             sCase = IIf(sWhere.Length = 0, "WHERE ", "Or ").ToString()
                             sWhere = sWhere & sCase & "TelNrN LIKE '%" & sTelNrN & "%' "
                         End If
@@ -371,7 +371,7 @@ Partial Friend Class clsSQL
                         Dim sCase As String = IIf(sWhere.Length = 0, "WHERE ", "AND ").ToString()
                         sWhere = sWhere & sCase & "Kontakt = '" & sKontakt3.Replace("'", "''") & "' "
                         Dim sTelNrN As String = GetNum(sKontakt3)
-                        If sTelNrN.Length > 0 Then
+                        If sTelNrN <> "-1" Then
                             sCase = IIf(sWhere.Length = 0, "WHERE ", "Or ").ToString()
                             sWhere = sWhere & sCase & "TelNrN = '" & sTelNrN & "' "
                         End If
@@ -382,7 +382,7 @@ Partial Friend Class clsSQL
                         Dim sCase As String = IIf(sWhere.Length = 0, "WHERE ", "AND ").ToString()
                         sWhere = sWhere & sCase & "Kontakt LIKE '%" & sKontakt3.Replace("'", "''") & "%' "
                         Dim sTelNrN As String = GetNum(sKontakt3)
-                        If sTelNrN.Length > 0 Then
+                        If sTelNrN <> "-1" Then
                             sCase = IIf(sWhere.Length = 0, "WHERE ", "Or ").ToString()
                             sWhere = sWhere & sCase & "TelNrN LIKE '%" & sTelNrN & "%' "
                         End If
