@@ -152,6 +152,15 @@ Public Class SchedulingTests
     End Sub
 
     <Fact>
+    Public Sub FindOfAUserKeepsToTheWindow()
+        For Each nTag As Integer In {8, 9, 10, 11}
+            Neu(T(CStr(nTag), New Date(2027, 3, nTag, 8, 0, 0), New Date(2027, 3, nTag, 12, 0, 0)), "101")
+        Next
+        Assert.True(m_oTermine.Find(New clsUser With {.PersNr = "101"}, CStr(#3/9/2027#), CStr(#3/10/2027 11:59:59 PM#)))
+        Assert.Equal("9,10", Texte())
+    End Sub
+
+    <Fact>
     Public Sub FindsByOrderAddressAndSeries()
         Dim oA As clsTermin = T("A", #1/7/2030 8:00#, #1/7/2030 12:00#)
         oA.TypNr = "P-1" : oA.Adresse = "KUN1"

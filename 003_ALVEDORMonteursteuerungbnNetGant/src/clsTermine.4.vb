@@ -331,11 +331,9 @@ Partial Public Class clsTermine
 
         rs = New bnNETDbConn.clsConnRS
 
-        ' And binds tighter than Or, so this reads (TerminVon >= terminvon and PersNr) or
-        ' (TerminBis <= terminbis and PersNr). It returns every appointment of the person that
-        ' starts on or after terminvon or ends on or before terminbis, not only those lying
-        ' between the two.
-        SQL1 = "SELECT MontStrgTermine.*, MontStrgPers.PersNr, *FROM MontStrgTermine INNER JOIN MontStrgPers ON MontstrgTermine.TerminID = MontStrgPers.fkTerminID WHERE MontstrgTermine.TerminVon >= " & DatumLiteral(terminvon) & " AND MontStrgPers.PersNr = '" & Replace(objuser.PersNr, "'", "''") & "' OR MontstrgTermine.TerminBis <= " & DatumLiteral(terminbis) & " AND MontStrgPers.PersNr = '" & Replace(objuser.PersNr, "'", "''") & "';"
+        ' Returns the appointments of the person that start on or after terminvon and end on or
+        ' before terminbis.
+        SQL1 = "SELECT MontStrgTermine.*, MontStrgPers.PersNr, *FROM MontStrgTermine INNER JOIN MontStrgPers ON MontstrgTermine.TerminID = MontStrgPers.fkTerminID WHERE MontstrgTermine.TerminVon >= " & DatumLiteral(terminvon) & " AND MontStrgPers.PersNr = '" & Replace(objuser.PersNr, "'", "''") & "' AND MontstrgTermine.TerminBis <= " & DatumLiteral(terminbis) & " AND MontStrgPers.PersNr = '" & Replace(objuser.PersNr, "'", "''") & "';"
 
         objList = New bnNETDbConn.clsConnDB
 
