@@ -319,6 +319,19 @@ Public Class SchedulingTests
     End Sub
 
     <Fact>
+    Public Sub SaveAnzeigeAddsThePlannedHoursToTheAppointmentOfTheRow()
+        Dim oA As clsTermin = Neu(T("A", #3/8/2027 8:00#, #3/8/2027 12:00#), "101", "ABC")
+        Dim oB As clsTermin = Neu(T("B", #3/9/2027 8:00#, #3/9/2027 12:00#), "ABC")
+        Dim nZeile As Integer = oA.oUsers(1).ID
+        Assert.Equal(oB.TerminID, nZeile)
+        m_oUsers.ohneMSGBoxen = True
+        Assert.True(m_oUsers.SaveAnzeige(CStr(nZeile), "100", "1"))
+        Assert.Equal("100|1", m_oDb.Value("SELECT PersNr || '|' || PersArt FROM MontStrgPers WHERE ID = " & nZeile))
+        Assert.Equal(8.0, CDbl(m_oDb.Value("SELECT RAZ FROM MontStrgTermine WHERE TerminID = " & oA.TerminID)))
+        Assert.Equal(0.0, CDbl(m_oDb.Value("SELECT RAZ FROM MontStrgTermine WHERE TerminID = " & oB.TerminID)))
+    End Sub
+
+    <Fact>
     Public Sub NameOfATechnicianOrALogin()
         Assert.Equal("Meier", New clsUser With {.PersNr = "100"}.PersName)
         Assert.Equal("Anna Berg", New clsUser With {.PersNr = "ABC"}.PersName)

@@ -938,10 +938,14 @@ adNewUDR:
         If IniRead("Monteursteuerung", "ohneTerminUeberschneidung", "", AppPath & "bnContrl.ini") = "1" Then
             ohneMSGBoxen = True
         End If
+        ' The key is the MontStrgPers row ID; the appointment is that row's fkTerminID.
+        Dim oPersRow As New clsUsers
+        oPersRow.FindPersID(CInt(Val(TerminItemKey)))
+        Dim nTerminID As Integer = If(oPersRow.Count > 0, oPersRow(0).fkTerminID, -1)
         If Not ohneMSGBoxen Then
             Dim Termine As New clsTermine
             Dim Termin As New clsTermin
-            Termin.TerminID = TerminItemKey
+            Termin.TerminID = nTerminID
             Termine.Init(modDefaultDim.AppPath, modDefaultDim.LoginInfo, modDefaultDim.BenutztEigeneGrdDaten, DemoVersion)
             Termine.Find(Termin)
             If Termine.Count > 0 Then ' Termin gefunden
@@ -983,7 +987,7 @@ adNewUDR:
         '**************************************
 
         If Art = 1 Then    'Monteur 2005-06-07 19725
-            RAZ(TerminItemKey, PersNr)
+            RAZ(nTerminID, PersNr)
         End If
 
 
@@ -994,7 +998,6 @@ adNewUDR:
         Dim sKey As String = TerminItemKey
         ' A non-numeric key is replaced by -1 so the SQL stays a numeric comparison.
         If Not IsNumeric(sKey) Then sKey = "-1"
-        ' The same key serves as appointment ID in the overlap check and RAZ, and as row ID here.
         Dim strSQL As String = "Select * FROM MontStrgPers WHERE ID = " & sKey & ";"
 
         Dim db As New ALVEDOR.Basics.bnNETDbConn.clsConnDB
