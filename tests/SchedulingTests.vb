@@ -156,7 +156,7 @@ Public Class SchedulingTests
         For Each nTag As Integer In {8, 9, 10, 11}
             Neu(T(CStr(nTag), New Date(2027, 3, nTag, 8, 0, 0), New Date(2027, 3, nTag, 12, 0, 0)), "101")
         Next
-        Assert.True(m_oTermine.Find(New clsUser With {.PersNr = "101"}, CStr(#3/9/2027#), CStr(#3/10/2027 11:59:59 PM#)))
+        Assert.True(m_oTermine.Find(New clsUser With {.PersNr = "101"}, "03/09/2027", "03/10/2027 23:59:59"))
         Assert.Equal("9,10", Texte())
     End Sub
 
