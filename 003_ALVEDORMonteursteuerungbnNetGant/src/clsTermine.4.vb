@@ -333,7 +333,7 @@ Partial Public Class clsTermine
 
         ' Returns the appointments of the person that start on or after terminvon and end on or
         ' before terminbis.
-        SQL1 = "SELECT MontStrgTermine.*, MontStrgPers.PersNr, *FROM MontStrgTermine INNER JOIN MontStrgPers ON MontstrgTermine.TerminID = MontStrgPers.fkTerminID WHERE MontstrgTermine.TerminVon >= " & DatumLiteral(terminvon) & " AND MontStrgPers.PersNr = '" & Replace(objuser.PersNr, "'", "''") & "' AND MontstrgTermine.TerminBis <= " & DatumLiteral(terminbis) & " AND MontStrgPers.PersNr = '" & Replace(objuser.PersNr, "'", "''") & "';"
+        SQL1 = "SELECT MontStrgTermine.*, MontStrgPers.PersNr, *FROM MontStrgTermine INNER JOIN MontStrgPers ON MontstrgTermine.TerminID = MontStrgPers.fkTerminID WHERE MontstrgTermine.TerminVon >= " & DatumLiteral(terminvon) & " AND MontStrgPers.PersNr = '" & Replace(objuser.PersNr, "'", "''") & "' AND MontstrgTermine.TerminBis <= " & DatumLiteral(terminbis) & ";"
 
         objList = New bnNETDbConn.clsConnDB
 
