@@ -938,9 +938,12 @@ adNewUDR:
         If IniRead("Monteursteuerung", "ohneTerminUeberschneidung", "", AppPath & "bnContrl.ini") = "1" Then
             ohneMSGBoxen = True
         End If
+        Dim sKey As String = TerminItemKey
+        ' A non-numeric key is replaced by -1 so the SQL stays a numeric comparison.
+        If Not IsNumeric(sKey) Then sKey = "-1"
         ' The key is the MontStrgPers row ID; the appointment is that row's fkTerminID.
         Dim oPersRow As New clsUsers
-        oPersRow.FindPersID(CInt(Val(TerminItemKey)))
+        oPersRow.FindPersID(CInt(sKey))
         Dim nTerminID As Integer = If(oPersRow.Count > 0, oPersRow(0).fkTerminID, -1)
         If Not ohneMSGBoxen Then
             Dim Termine As New clsTermine
@@ -995,9 +998,6 @@ adNewUDR:
         Dim clsUss As New clsUsers
         Dim clsU As New clsUser
         Dim rs As New ALVEDOR.Basics.bnNETDbConn.clsConnRS
-        Dim sKey As String = TerminItemKey
-        ' A non-numeric key is replaced by -1 so the SQL stays a numeric comparison.
-        If Not IsNumeric(sKey) Then sKey = "-1"
         Dim strSQL As String = "Select * FROM MontStrgPers WHERE ID = " & sKey & ";"
 
         Dim db As New ALVEDOR.Basics.bnNETDbConn.clsConnDB
