@@ -129,12 +129,14 @@ Public Class Adresse
     ' #########################################
 #Region "New, ctor"
     ''' <summary>
-    ''' Parameterless constructor, as COM creation requires. It runs none of the New* calls of the
-    ''' other constructor. The sub-objects then have no server and Kontakt1 to Kontakt3 get no
-    ''' initial entry.
+    ''' Parameterless constructor, as COM creation requires. Apart from the initial entries of
+    ''' Kontakt1 to Kontakt3, it runs none of the New* calls of the other constructor. The
+    ''' sub-objects then have no server.
     ''' </summary>
     Public Sub New()
-
+        Kontakt1.NewKontakt(0)
+        Kontakt2.NewKontakt(0)
+        Kontakt3.NewKontakt(0)
     End Sub
     ''' <summary>
     ''' Builds a usable empty address. The server is handed to the sub-objects first, so the New*
