@@ -24,10 +24,11 @@ Partial Public Class Adressen
 
         ' Records the step in progress, so the error log names where the failure happened.
         Dim sFunction As String = ""
+        Dim oGrdSrv As clsBnNETGrdSrv = Nothing
 
         Try
             sFunction = "Grunddaten auslesen"
-            Dim oGrdSrv As New clsBnNETGrdSrv
+            oGrdSrv = New clsBnNETGrdSrv
             oGrdSrv.init(clsBnNETInit.AppPath, clsBnNETInit.LoginInfo, clsBnNETInit.EigeneGrundDaten, "")
 
             sFunction = "Grunddaten für VIS auslesen"
@@ -150,6 +151,7 @@ Partial Public Class Adressen
 
             End If
             oGrdSrv.Dispose()
+            oGrdSrv = Nothing
 
             sFunction = "Debitoren-/Kreditorennummer ermitteln"
             ' -1 as the second argument means there is no previous number, because this is a new
@@ -179,6 +181,7 @@ Partial Public Class Adressen
             Return True
 
         Catch ex As Exception
+            If oGrdSrv IsNot Nothing Then oGrdSrv.Dispose()
             ErrorLog(ex, "Fehler beim Hinzufügen der Adresse!" & vbNewLine & _
                      "Bei: '" & sFunction & "'", modErrorLog.enuLogType.Full, AddressServer.nErrorMessageType, MessageBoxIcon.Error, _
                      clsBnNETInit.LoginInfo, modMain.APP_NAME, _addressService.sLogFile)
@@ -272,10 +275,11 @@ Partial Public Class Adressen
     Private Function AddressUpdate(ByVal oNewAddress As Adresse, ByVal bTextRech As Boolean) As Boolean
 
         Dim sFunction As String = ""
+        Dim oGrdSrv As clsBnNETGrdSrv = Nothing
 
         Try
             sFunction = "Grunddaten auslesen"
-            Dim oGrdSrv As New clsBnNETGrdSrv
+            oGrdSrv = New clsBnNETGrdSrv
             oGrdSrv.init(clsBnNETInit.AppPath, clsBnNETInit.LoginInfo, clsBnNETInit.EigeneGrundDaten, "")
 
             sFunction = "Grunddaten für VIS auslesen"
@@ -380,6 +384,7 @@ Partial Public Class Adressen
 
             End If
             oGrdSrv.Dispose()
+            oGrdSrv = Nothing
 
             Dim clsTmpAdress As New Adressen(_addressService)
             ' This loads the address as it is stored, before the new values are written.
@@ -405,12 +410,13 @@ Partial Public Class Adressen
             If _currentIndex > 0 Then
                 ' Type 0 sends the change to accounting. If that fails, the method returns False
                 ' even though the local update has already been saved.
-                If Not Address2VIS(oNewAddress, 0, _addressService.oFilePath.GetDBPfad(DBArten.KU)) Then Return False
+                If Not Address2VIS(oNewAddress, 0, _addressService.oFilePath.GetDBPfad(DBArten.IZ)) Then Return False
             End If
 
             Return True
 
         Catch ex As Exception
+            If oGrdSrv IsNot Nothing Then oGrdSrv.Dispose()
             ErrorLog(ex, "Fehler beim Ändern der Adresse!" & vbNewLine & _
                      "Bei: '" & sFunction & "'", modErrorLog.enuLogType.Full, AddressServer.nErrorMessageType, MessageBoxIcon.Error, _
                      clsBnNETInit.LoginInfo, modMain.APP_NAME, _addressService.sLogFile)
@@ -454,6 +460,10 @@ Partial Public Class Adressen
             Return True
 
         Catch ex As Exception
+            If Not bDBAdressOpen AndAlso _addressService.SQL.dbAdressen IsNot Nothing Then
+                _addressService.SQL.dbAdressen.CloseDatabase()
+                _addressService.SQL.dbAdressen = Nothing
+            End If
             ErrorLog(ex, "Fehler beim Löschen aller bestehenden Kontakte zur Adresse '" & sAdrNrGes & "'!", _
                      modErrorLog.enuLogType.Full, AddressServer.nErrorMessageType, MessageBoxIcon.Error, _
                      clsBnNETInit.LoginInfo, modMain.APP_NAME, _addressService.sLogFile)
