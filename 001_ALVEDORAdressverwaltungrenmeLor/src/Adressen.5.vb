@@ -246,7 +246,7 @@ Partial Public Class Adressen
                     ' results.
                     If sWhere = "" Then
                         If Not bDbOpen Then
-                            _addressService.SQL.rsAdressen = Nothing
+                            _addressService.SQL.rsTextRech = Nothing
                             _addressService.SQL.dbAdressen.CloseDatabase()
                             _addressService.SQL.dbAdressen = Nothing
                         End If
@@ -558,13 +558,14 @@ Partial Public Class Adressen
                         Return -1
                     End If
                     ' If the lookup finds nothing while AllgemeineAdressFelderVerwenden is set, it
-                    ' is retried once with the flag cleared. The flag is set back to True after a
-                    ' successful retry.
+                    ' is retried once with the flag cleared. The flag is set back to True after the
+                    ' retry.
                     If _addressService.SQL.rsAdresse.RecordCount = 0 And _addressService.AllgemeineAdressFelderVerwenden Then
                         _addressService.AllgemeineAdressFelderVerwenden = False
                         If Not _addressService.SQL.QueryAdresse(sAdrNrGes, Adressen.enuAddressRange.AddressFull) Then
+                            _addressService.AllgemeineAdressFelderVerwenden = True
                             If Not bDbOpen Then
-                                _addressService.SQL.rsAdressNext = Nothing
+                                _addressService.SQL.rsAdressMin = Nothing
                                 _addressService.SQL.rsAdresse = Nothing
                                 _addressService.SQL.dbAdressen.CloseDatabase()
                                 _addressService.SQL.dbAdressen = Nothing
@@ -588,6 +589,7 @@ Partial Public Class Adressen
                     nIndex = m_nCount
                     m_nCount = m_nCount + 1
                     If Not AdressDataFromRecordset(_addressService.SQL.rsAdresse, nIndex, Adressen.enuAddressRange.AddressFull) Then
+                        m_nCount = m_nCount - 1
                         If Not bDbOpen Then
                             _addressService.SQL.rsAdressMin = Nothing
                             _addressService.SQL.rsAdresse = Nothing
