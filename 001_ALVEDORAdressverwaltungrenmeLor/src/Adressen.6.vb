@@ -82,8 +82,9 @@ Partial Public Class Adressen
                 _addressService.AllgemeineAdressFelderVerwenden = False
                 If _addressService.SQL.QueryAdresse(sAdNrGes, enuAddressRange.AddressFull) = False Then
                     MoveLast = -1
+                    _addressService.AllgemeineAdressFelderVerwenden = True
                     If bDBIsOpen = False Then
-                        _addressService.SQL.rsAdressNext = Nothing
+                        _addressService.SQL.rsAdressMax = Nothing
                         _addressService.SQL.rsAdresse = Nothing
                         _addressService.SQL.dbAdressen.CloseDatabase()
                         _addressService.SQL.dbAdressen = Nothing
@@ -110,10 +111,11 @@ Partial Public Class Adressen
                 ' 3, and m_nCount becomes 4.
                 ReDim Preserve m_Adressen(m_nCount)
                 nIndex = m_nCount
-                ' The count is raised before the record is loaded, so it stays raised when
+                ' The count is raised before the record is loaded and lowered again when
                 ' AdressDataFromRecordset returns False.
                 m_nCount += 1
                 If AdressDataFromRecordset(_addressService.SQL.rsAdresse, nIndex, enuAddressRange.AddressFull) = False Then
+                    m_nCount -= 1
                     If bDBIsOpen = False Then
                         _addressService.SQL.rsAdressMax = Nothing
                         _addressService.SQL.rsAdresse = Nothing
@@ -201,6 +203,7 @@ Partial Public Class Adressen
                 _addressService.AllgemeineAdressFelderVerwenden = False
                 If _addressService.SQL.QueryAdresse(sAdNrGes, enuAddressRange.AddressFull) = False Then
                     MoveNext = -1
+                    _addressService.AllgemeineAdressFelderVerwenden = True
                     If bDBIsOpen = False Then
                         _addressService.SQL.rsAdressNext = Nothing
                         _addressService.SQL.rsAdresse = Nothing
@@ -227,6 +230,7 @@ Partial Public Class Adressen
                 nIndex = m_nCount
                 m_nCount += 1
                 If AdressDataFromRecordset(_addressService.SQL.rsAdresse, nIndex, enuAddressRange.AddressFull) = False Then
+                    m_nCount -= 1
                     If bDBIsOpen = False Then
                         _addressService.SQL.rsAdressNext = Nothing
                         _addressService.SQL.rsAdresse = Nothing
@@ -313,8 +317,9 @@ Partial Public Class Adressen
                 _addressService.AllgemeineAdressFelderVerwenden = False
                 If _addressService.SQL.QueryAdresse(sAdNrGes, enuAddressRange.AddressFull) = False Then
                     MovePrevious = -1
+                    _addressService.AllgemeineAdressFelderVerwenden = True
                     If bDBIsOpen = False Then
-                        _addressService.SQL.rsAdressNext = Nothing
+                        _addressService.SQL.rsAdressPrev = Nothing
                         _addressService.SQL.rsAdresse = Nothing
                         _addressService.SQL.dbAdressen.CloseDatabase()
                         _addressService.SQL.dbAdressen = Nothing
@@ -339,6 +344,7 @@ Partial Public Class Adressen
                 nIndex = m_nCount
                 m_nCount += 1
                 If AdressDataFromRecordset(_addressService.SQL.rsAdresse, nIndex, enuAddressRange.AddressFull) = False Then
+                    m_nCount -= 1
                     If bDBIsOpen = False Then
                         _addressService.SQL.rsAdressPrev = Nothing
                         _addressService.SQL.rsAdresse = Nothing
