@@ -36,9 +36,11 @@ Partial Public Class Adressen
     ''' </summary>
     Public Function Convert2Debitor(ByRef oAdresse As Adresse) As Boolean
         Dim bRdSetOPen As Boolean
+        Dim oGrundsrv As clsBnNETGrdSrv = Nothing
 
         Try
-            Dim oGrundsrv As New clsBnNETGrdSrv
+            bRdSetOPen = Not Me._addressService.SQL.dbAdressen Is Nothing
+            oGrundsrv = New clsBnNETGrdSrv
             Dim sControl, sEinstellung As String
             Dim bIntern As Boolean
             Dim sNewDebitNr As String
@@ -134,6 +136,7 @@ Partial Public Class Adressen
             End With
 
             oGrundsrv.Dispose()
+            oGrundsrv = Nothing
 
             With oAdresse
                 ' A result of "-1" means no number was assigned. The conversion is then skipped,
@@ -166,13 +169,13 @@ Partial Public Class Adressen
                     .DebitKreditNr = CInt(sNewDebitNr)
 
                     If Not Me._addressService.SQL.UpdateDebitNr(.AddressNumberCombined, sNewDebitNr) Then
-                        ' The old values are put back only when this method opened the connection.
-                        ' Otherwise the caller gets the address with the new type and number even
-                        ' though the update failed.
+                        ' The old values are always put back. The connection is closed only when
+                        ' this method opened it.
+                        'Daten zurücksetzen, falls SQL- Updates nicht erfolgreich waren:
+                        .AdressArt = nAdrArtGes
+                        .DebitKreditNr = nDebitNr
+
                         If Not bRdSetOPen Then
-                            'Daten zurücksetzen, falls SQL- Updates nicht erfolgreich waren:
-                            .AdressArt = nAdrArtGes
-                            .DebitKreditNr = nDebitNr
 
                             Me._addressService.SQL.dbAdressen.CloseDatabase()
                             Me._addressService.SQL.dbAdressen = Nothing
@@ -188,6 +191,15 @@ Partial Public Class Adressen
                     ' Address2VIS does not undo it.
                     If Me._currentIndex > 0 Then
                         If Not Me.Address2VIS(oAdresse, 0, Me._addressService.oFilePath.GetDBPfad(DBArten.Adressen)) Then
+                            If Not bRdSetOPen Then
+                                rsDebitKreditNr = Nothing
+                                rsDebitKreditNrMax = Nothing
+
+                                If Not Me._addressService.SQL.dbAdressen Is Nothing Then
+                                    Me._addressService.SQL.dbAdressen.CloseDatabase()
+                                End If
+                                Me._addressService.SQL.dbAdressen = Nothing
+                            End If
                             Return False
                         End If
                     End If
@@ -211,6 +223,7 @@ Partial Public Class Adressen
             Return True
 
         Catch ex As Exception
+            If oGrundsrv IsNot Nothing Then oGrundsrv.Dispose()
             ' Same cleanup as on the normal path, so a connection opened here does not stay open
             ' after an error.
             If Not bRdSetOPen Then
