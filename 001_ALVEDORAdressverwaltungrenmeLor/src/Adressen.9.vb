@@ -244,6 +244,7 @@ Partial Public Class Adressen
         ' disposed again.
         Dim bOffen As Boolean
         Dim sResult As String = ""
+        Dim oGrdSrv As clsBnNETGrdSrv = Nothing
 
         Try
 
@@ -322,24 +323,26 @@ Partial Public Class Adressen
                 _addressService.SQL.dbAdressen = Nothing
             End If
 
-            Dim oGrdSrv As New clsBnNETGrdSrv
+            oGrdSrv = New clsBnNETGrdSrv
             oGrdSrv.init(clsBnNETInit.AppPath, clsBnNETInit.LoginInfo, clsBnNETInit.EigeneGrundDaten, "")
             ' The index is marked as rebuilt even when single addresses failed; those are only
             ' listed in the message above. With no addresses at all the early return skips this,
             ' and the setting is left untouched.
             oGrdSrv.Schreiben("TextRechOk", enumFeldtyp.kToggle, "1")
             oGrdSrv.Dispose()
+            oGrdSrv = Nothing
 
             Return True
 
         Catch ex As Exception
+            If oGrdSrv IsNot Nothing Then oGrdSrv.Dispose()
             ErrorLog(ex, "Fehler beim Erstellen der Textrecherche!", _
                      modErrorLog.enuLogType.Full, AddressServer.nErrorMessageType, MessageBoxIcon.Error, clsBnNETInit.LoginInfo, APP_NAME, _addressService.sLogFile)
 
             ' As on the normal path, only a connection opened by this call is disposed.
             If Not bOffen Then
-                _addressService.SQL.rsAdressen.Dispose()
-                _addressService.SQL.dbAdressen.Dispose()
+                If Not (_addressService.SQL.rsAdressen Is Nothing) Then _addressService.SQL.rsAdressen.Dispose()
+                If Not (_addressService.SQL.dbAdressen Is Nothing) Then _addressService.SQL.dbAdressen.Dispose()
                 _addressService.SQL.rsAdressen = Nothing
                 _addressService.SQL.dbAdressen = Nothing
             End If
