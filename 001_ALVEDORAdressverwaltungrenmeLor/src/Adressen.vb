@@ -303,14 +303,18 @@ Partial Public Class Adressen
     ''' </summary>
     Private Function AddAllgemeineAdressfelder(oNewAdresse As Adresse) As Boolean
         Dim bOpeningDatabase As Boolean
+        Dim bReopenAdress As Boolean
 
         If Not _addressService.AllgemeineAdressFelderVerwenden Then Return True
 
         Try
             ' In this branch bOpeningDatabase stays False, so the Finally block always closes
-            ' and clears dbAdressen, even when the caller had it open.
+            ' and clears dbAdressen; a connection the caller had open is opened again.
             If _addressService.oFilePath.GetDBPfad(DBArten.dbAdr) <> _addressService.oFilePath.GetDBPfad(DBArten.dbGrund) Then
-                _addressService.SQL.dbAdressen.CloseDatabase()
+                If Not _addressService.SQL.dbAdressen Is Nothing Then
+                    bReopenAdress = True
+                    _addressService.SQL.dbAdressen.CloseDatabase()
+                End If
                 If Not _addressService.SQL.dbOpenGrunddaten() Then Return False
             Else
                 ' Datenbank ist geöffnet?
@@ -355,6 +359,7 @@ Partial Public Class Adressen
                     .dbAdressen = Nothing
                 End With
             End If
+            If bReopenAdress Then _addressService.SQL.dbOpenAdress()
         End Try
 
     End Function
@@ -432,7 +437,7 @@ Partial Public Class Adressen
         Finally
             If Not bOpeningDatabase Then
                 With _addressService.SQL
-                    .rsNewAdrNrN = Nothing
+                    .rsAdresse = Nothing
 
                     If Not .dbAdressen Is Nothing Then
                         .dbAdressen.CloseDatabase()
@@ -444,12 +449,16 @@ Partial Public Class Adressen
     End Function
     Public Function UpdateAllgemeineAdressfelder(oNewAdresse As Adresse) As Boolean
         Dim bOpeningDatabase As Boolean
+        Dim bReopenAdress As Boolean
 
         If Not _addressService.AllgemeineAdressFelderVerwenden Then Return True
 
         Try
             If _addressService.oFilePath.GetDBPfad(DBArten.dbAdr) <> _addressService.oFilePath.GetDBPfad(DBArten.dbGrund) Then
-                _addressService.SQL.dbAdressen.CloseDatabase()
+                If Not _addressService.SQL.dbAdressen Is Nothing Then
+                    bReopenAdress = True
+                    _addressService.SQL.dbAdressen.CloseDatabase()
+                End If
                 If Not _addressService.SQL.dbOpenGrunddaten() Then Return False
             Else
                 ' Datenbank ist geöffnet?
@@ -478,7 +487,7 @@ Partial Public Class Adressen
         Finally
             If Not bOpeningDatabase Then
                 With _addressService.SQL
-                    .rsNewAdrNrN = Nothing
+                    .rsAdresse = Nothing
 
                     If Not .dbAdressen Is Nothing Then
                         .dbAdressen.CloseDatabase()
@@ -486,6 +495,7 @@ Partial Public Class Adressen
                     .dbAdressen = Nothing
                 End With
             End If
+            If bReopenAdress Then _addressService.SQL.dbOpenAdress()
         End Try
 
     End Function
