@@ -104,7 +104,7 @@ Public Class Anreden
         Dim i As Integer = 1
 
         ' An ID of -1 asks for a new number. The loop repeats while QueryAnrede still finds a
-        ' record with that ID.
+        ' record with that ID, which is then reset to -1 so the next pass asks for a new one.
         Do
             If oNewAnrede.AnredeID = -1 Then
                 If Not m_oAdrSrv.SQL.QueryAnredeIdNext Then
@@ -132,6 +132,7 @@ Public Class Anreden
                 End If
                 Return -1
             End If
+            If m_oAdrSrv.SQL.rsAnrede.RecordCount > 0 Then oNewAnrede.AnredeID = -1
             i += 1
             ' i starts at 1, so this gives up with -1 after nine lookups that found the ID taken.
             If i = 10 Then
@@ -347,12 +348,13 @@ Public Class Anreden
             Return True
         End If
         If Not AnredeDataFromRecordset(m_oAdrSrv.SQL.rsAnrede, -1) Then
+            m_nCount = 0
             If Not blnOpenHere Then
                 m_oAdrSrv.SQL.rsAnrede = Nothing
                 m_oAdrSrv.SQL.dbAdressen.CloseDatabase()
                 m_oAdrSrv.SQL.dbAdressen = Nothing
             End If
-            Return True
+            Return False
         End If
 
         If Not blnOpenHere Then
@@ -394,7 +396,15 @@ Public Class Anreden
             End If
             Return True
         End If
-        AnredeDataFromRecordset(m_oAdrSrv.SQL.rsAnreden, -1)
+        If Not AnredeDataFromRecordset(m_oAdrSrv.SQL.rsAnreden, -1) Then
+            m_nCount = 0
+            If Not blnOpenHere Then
+                m_oAdrSrv.SQL.rsAnreden = Nothing
+                m_oAdrSrv.SQL.dbAdressen.CloseDatabase()
+                m_oAdrSrv.SQL.dbAdressen = Nothing
+            End If
+            Return False
+        End If
 
         If Not blnOpenHere Then
             m_oAdrSrv.SQL.rsAnreden = Nothing
@@ -435,7 +445,15 @@ Public Class Anreden
                 End If
                 Return True
             Else
-                AnredeDataFromRecordset(m_oAdrSrv.SQL.rsAnreden, -1)
+                If Not AnredeDataFromRecordset(m_oAdrSrv.SQL.rsAnreden, -1) Then
+                    m_nCount = 0
+                    If Not blnOpenHere Then
+                        m_oAdrSrv.SQL.rsAnreden = Nothing
+                        m_oAdrSrv.SQL.dbAdressen.CloseDatabase()
+                        m_oAdrSrv.SQL.dbAdressen = Nothing
+                    End If
+                    Return False
+                End If
             End If
         End If
 
