@@ -179,8 +179,8 @@ Imports ALVEDOR.Common
 			bDBOpen = True
 		End If
 		
-		' The loop ends once QueryBank finds no row for the ID. A new ID is fetched only while
-		' BankID is -1, which means only on the first pass.
+		' The loop ends once QueryBank finds no row for the ID. A new ID is fetched while
+		' BankID is -1, which means on the first pass and after a pass that found the ID taken.
 		nLoop = 1
 		Do 
 			
@@ -217,6 +217,7 @@ Imports ALVEDOR.Common
 				
 				Exit Function
 			End If
+			If m_oAdrSrv.SQL.rsBank.RecordCount <> 0 Then oNewBank.BankID = -1
 			
 			nLoop = nLoop + 1
 			' nLoop starts at 1 and is raised before this check, so the ninth pass that still
@@ -459,9 +460,9 @@ Imports ALVEDOR.Common
 		
 		If m_oAdrSrv.SQL.dbAdressen Is Nothing Then
 			If Not m_oAdrSrv.SQL.dbOpenAdress Then
-				' If the database cannot be opened, this overload returns True with Count 0,
-				' unlike the other overloads.
-				Find = True
+				' If the database cannot be opened, this overload returns False with Count 0,
+				' like the other overloads.
+				Find = False
 				Exit Function
 			End If
 		Else
@@ -660,12 +661,12 @@ Imports ALVEDOR.Common
 			' With nIndex -1 the whole list is rebuilt from the recordset; otherwise only slot
 			' nIndex is filled, from the current row.
 			If nIndex = -1 Then
-				' Count is set before the rows are read, so after an error it still holds
-				' RecordCount. Callers never pass a recordset with 0 rows here.
-				m_nCount = RS.RecordCount
-				ReDim Preserve m_Banken(m_nCount - 1)
+				' Count grows with each row read, so after an error it covers only the rows
+				' read. Callers never pass a recordset with 0 rows here.
+				ReDim Preserve m_Banken(RS.RecordCount - 1)
+				m_nCount = 0
 				nStart = 0
-				nStop = m_nCount - 1
+				nStop = RS.RecordCount - 1
 			Else
 				nStart = nIndex
 				nStop = nIndex
@@ -683,6 +684,7 @@ Imports ALVEDOR.Common
 						.BLZN = RS.Field("BLZN")
                         .BIC = RS.Field("BIC")
 					End With
+					If nIndex = -1 Then m_nCount = i + 1
 					' Rows are read in recordset order starting at its current position, one row
 					' per slot.
 					.MoveNext(1)
