@@ -188,6 +188,7 @@ Public Class BriefAnreden
 				Exit Function
 			End If
 			'Id erhöhen
+			If m_oAdrSrv.SQL.rsBriefAnrede.RecordCount > 0 Then oNewBriefAnrede.BriefAnredeID = oNewBriefAnrede.BriefAnredeID + 1
 			nNewBriefAnredeId = nNewBriefAnredeId + 1
 			If nNewBriefAnredeId = 10 Then
 				If Not bDbOpen Then
@@ -747,13 +748,13 @@ Public Class BriefAnreden
 
             'collection neu definieren
             If nIndex = -1 Then
-                ' Count is set before reading. If an exception occurs partway through, Count still
-                ' equals RecordCount, while the slots after the failure keep their previous
-                ' contents or stay empty.
-                m_nCount = RS.RecordCount
-                ReDim Preserve m_BriefAnreden(m_nCount - 1)
+                ' Count grows with each record read. If an exception occurs partway through, Count
+                ' covers only the records read so far, while the slots after the failure keep
+                ' their previous contents or stay empty.
+                ReDim Preserve m_BriefAnreden(RS.RecordCount - 1)
+                m_nCount = 0
                 s = 0
-                e = m_nCount - 1
+                e = RS.RecordCount - 1
             Else
                 s = nIndex
                 e = nIndex
@@ -771,6 +772,7 @@ Public Class BriefAnreden
                     .BriefAnredeRaw = RS.Field("BriefAnrede")
                     .Status = RS.Field("BriefAnredeStatus")
                 End With
+                If nIndex = -1 Then m_nCount = i + 1
                 RS.MoveNext(1)
             Next
             BriefAnredeDataFromRecordset = True
