@@ -182,6 +182,7 @@ Imports ALVEDOR.Basics.bnNETDbConn
         Add = -1
         Exit Function
       End If
+      If Not (m_oAdrSrv.SQL.rsSelekt.RecordCount = 0) Then oNewSelekt.SelektId = -1
       nCnt = nCnt + 1
       ' Ends the loop with -1 once nCnt reaches 10, so the existence check runs at most nine
       ' times.
@@ -420,7 +421,7 @@ Imports ALVEDOR.Basics.bnNETDbConn
     m_nCount = 0
     If m_oAdrSrv.SQL.dbAdressen Is Nothing Then
       If Not (m_oAdrSrv.SQL.dbOpenAdress()) Then
-        Find = True
+        Find = False
         Exit Function
       End If
     Else
@@ -470,7 +471,7 @@ Imports ALVEDOR.Basics.bnNETDbConn
     m_nCount = 0
     If m_oAdrSrv.SQL.dbAdressen Is Nothing Then
       If Not (m_oAdrSrv.SQL.dbOpenAdress()) Then
-        Find = True
+        Find = False
         Exit Function
       End If
     Else
@@ -482,7 +483,7 @@ Imports ALVEDOR.Basics.bnNETDbConn
         m_oAdrSrv.SQL.dbAdressen.CloseDatabase()
         m_oAdrSrv.SQL.dbAdressen = Nothing
       End If
-      Find = True
+      Find = False
       Exit Function
     End If
     If m_oAdrSrv.SQL.rsSelekt.RecordCount = 0 Then
@@ -520,12 +521,12 @@ Imports ALVEDOR.Basics.bnNETDbConn
     Try
       Dim nStart, nStop As Integer
       If nIndex = -1 Then
-        ' Count is set before the loop, so after an exception it can include slots that were never
-        ' filled.
-        m_nCount = RS.RecordCount
-        ReDim Preserve m_Selekts(m_nCount - 1)
+        ' Count grows with each row read, so after an exception it covers only the rows read
+        ' completely.
+        ReDim Preserve m_Selekts(RS.RecordCount - 1)
+        m_nCount = 0
         nStart = 0
-        nStop = m_nCount - 1
+        nStop = RS.RecordCount - 1
       Else
         nStart = nIndex
         nStop = nIndex
@@ -538,6 +539,7 @@ Imports ALVEDOR.Basics.bnNETDbConn
           .SelektIndex = CInt(RS.Field("SelektIndex"))
           .Selekt = CStr(RS.Field("Selekt"))
         End With
+        If nIndex = -1 Then m_nCount = i + 1
         RS.MoveNext(1)
       Next i
       Return True
