@@ -352,12 +352,13 @@ Public Class SonderFaktoren
 
         'Sonderfaktordaten füllen
         If Not SonderFaktorDataFromRecordset(m_oAdrSrv.SQL.rsSonderFaktoren, -1) Then
+            m_nCount = 0
             If Not bDBTrManaged Then
                 m_oAdrSrv.SQL.rsSonderFaktoren = Nothing
                 m_oAdrSrv.SQL.dbAdressen.CloseDatabase()
                 m_oAdrSrv.SQL.dbAdressen = Nothing
             End If
-            Return True
+            Return False
         End If
 
         'Datenbank schließen
