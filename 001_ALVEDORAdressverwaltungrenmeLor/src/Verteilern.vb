@@ -297,12 +297,13 @@ Public Class Verteilern
 
         '\ store recordsetdata to 'Verteiler'-collection
         If Not VerteilerDataFromRecordset(m_oAdrSrv.SQL.rsVerteiler, -1) Then
+            m_nCount = 0
             If Not bOpen Then                                       '\ cleanup if databaseobject and recordsets
                 m_oAdrSrv.SQL.rsVerteiler = Nothing                 '\ were opened here
                 m_oAdrSrv.SQL.dbAdressen.CloseDatabase()
                 m_oAdrSrv.SQL.dbAdressen = Nothing
             End If
-            Find = True
+            Find = False
             Exit Function
         End If
 
@@ -413,7 +414,8 @@ Public Class Verteilern
         End If
 
         '\ store recordsetdata to 'Verteiler'-collection
-        VerteilerDataFromRecordset(m_oAdrSrv.SQL.rsVerteilern, -1)
+        Dim bLoaded As Boolean = VerteilerDataFromRecordset(m_oAdrSrv.SQL.rsVerteilern, -1)
+        If Not bLoaded Then m_nCount = 0
 
         If Not bOpen Then                                           '\ cleanup if databaseobject and recordsets
             m_oAdrSrv.SQL.rsVerteilern = Nothing                    '\ were opened here
@@ -421,7 +423,7 @@ Public Class Verteilern
             m_oAdrSrv.SQL.dbAdressen = Nothing
         End If
 
-        Find = True
+        Find = bLoaded
 
     End Function
 
