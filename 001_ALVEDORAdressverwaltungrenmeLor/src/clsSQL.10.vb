@@ -47,11 +47,13 @@ Partial Friend Class clsSQL
 
     Friend Function InsertAdressVerteiler(ByRef oNewAdressVerteiler As AdressVerteiler) As Boolean
         Dim sSQL As String
+        Dim sVerteiler As String = ""
 
         Try
             dbAdressen.Begintrans()
 
             With oNewAdressVerteiler
+                sVerteiler = "" & .Verteiler(0).Verteiler
                 ' Only the first entry of Verteiler is written and any further entries are
                 ' ignored. An empty list throws here, which rolls the transaction back and returns
                 ' False.
@@ -71,7 +73,7 @@ Partial Friend Class clsSQL
 
         Catch ex As Exception
             dbAdressen.RollBack()
-            ErrorLog(ex, "Der AdressVerteiler '" & oNewAdressVerteiler.Verteiler(0).Verteiler & " konnte nicht zur Adresse '" & oNewAdressVerteiler.AdrNrGes & "' gespeichert werden!", enuLogType.Full, AddressServer.nErrorMessageType, MessageBoxIcon.Exclamation, LoginInfo, APP_NAME, AddressService.sLogFile)
+            ErrorLog(ex, "Der AdressVerteiler '" & sVerteiler & " konnte nicht zur Adresse '" & oNewAdressVerteiler.AdrNrGes & "' gespeichert werden!", enuLogType.Full, AddressServer.nErrorMessageType, MessageBoxIcon.Exclamation, LoginInfo, APP_NAME, AddressService.sLogFile)
             Return False
         End Try
 
