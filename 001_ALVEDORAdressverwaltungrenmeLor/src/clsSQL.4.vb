@@ -61,6 +61,7 @@ Partial Friend Class clsSQL
       ' The five fields are saved together, or, through RollBack in the Catch, not at all.
       dbAdressen.Begintrans()
       With rsAdresse
+        .Edit()
         .Field("InfoText") = sInfoText
         .Field("UserAenderung") = sUser
         .Field("DatumAenderung") = dtDate
