@@ -116,15 +116,14 @@ Partial Friend Class clsSQL
                     End If
                     If sKontakt.Length > 0 Then
                         Dim sCase As String = IIf(sWhere.Length = 0, "WHERE ", "AND ").ToString()
-                        sWhere = sWhere & sCase & "Kontakt = '" & sKontakt.Replace("'", "''") & "' "
+                        sWhere = sWhere & sCase & "(Kontakt = '" & sKontakt.Replace("'", "''") & "' "
                     End If
                     If sTelNrN.Length > 0 Then
-                        ' The phone term joins with OR while the name terms join with AND, and SQL
-                        ' binds AND before OR. With all three filled, for example name 'A',
-                        ' Kontakt 'B' and number '123', the clause reads KontaktName = 'A' AND
-                        ' Kontakt = 'B' OR TelNrN = '123'. That returns every row with that
-                        ' number, whatever its name.
-                        Dim sCase As String = IIf(sWhere.Length = 0, "WHERE ", "OR ").ToString()
+                        ' The phone term is an alternative to the Kontakt term and shares its
+                        ' brackets, while the name term joins with AND. With all three filled, for
+                        ' example name 'A', Kontakt 'B' and number '123', the clause reads
+                        ' KontaktName = 'A' AND (Kontakt = 'B' OR TelNrN = '123').
+                        Dim sCase As String = IIf(sWhere.Length = 0, "WHERE ", IIf(sKontakt.Length > 0, "OR ", "AND ")).ToString()
                         ' Only a comma after the first character turns the input into a list, so
                         ' '123,456' becomes TelNrN IN ('123','456'). A leading comma gives IndexOf
                         ' 0, so ',123' is matched as one literal value. Quotes are doubled before
@@ -135,6 +134,7 @@ Partial Friend Class clsSQL
                             sWhere = sWhere & sCase & "TelNrN = '" & sTelNrN.Replace("'", "''") & "' "
                         End If
                     End If
+                    If sKontakt.Length > 0 Then sWhere = sWhere & ") "
 
                 Case enuOperator.opLike
                     If sName.Length > 0 Then
@@ -143,14 +143,15 @@ Partial Friend Class clsSQL
                     End If
                     If sKontakt.Length > 0 Then
                         Dim sCase As String = IIf(sWhere.Length = 0, "WHERE ", "AND ").ToString()
-                        sWhere = sWhere & sCase & "Kontakt LIKE '%" & sKontakt.Replace("'", "''") & "%' "
+                        sWhere = sWhere & sCase & "(Kontakt LIKE '%" & sKontakt.Replace("'", "''") & "%' "
                     End If
                     ' In LIKE mode the number is still compared with =, not LIKE. A comma list is
                     ' not split here and is matched as one literal string.
                     If sTelNrN.Length > 0 Then
-                        Dim sCase As String = IIf(sWhere.Length = 0, "WHERE ", "OR ").ToString()
+                        Dim sCase As String = IIf(sWhere.Length = 0, "WHERE ", IIf(sKontakt.Length > 0, "OR ", "AND ")).ToString()
                         sWhere = sWhere & sCase & "TelNrN = '" & sTelNrN.Replace("'", "''") & "' "
                     End If
+                    If sKontakt.Length > 0 Then sWhere = sWhere & ") "
             End Select
 
             sSQL = sSQL & sWhere & "ORDER BY AdrNrGes "
