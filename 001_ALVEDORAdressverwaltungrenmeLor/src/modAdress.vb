@@ -224,6 +224,10 @@ Module modAdress
             Return CInt(sDebitKreditNr)
 
         Catch ex As Exception
+            If dbAdressen IsNot Nothing Then
+                dbAdressen.CloseDatabase()
+                dbAdressen = Nothing
+            End If
             Return -1
         End Try
 
@@ -396,6 +400,10 @@ Module modAdress
             End If
 
         Catch ex As Exception
+            If dbAdressen IsNot Nothing Then
+                dbAdressen.CloseDatabase()
+                dbAdressen = Nothing
+            End If
             Return -1
         End Try
 
