@@ -73,9 +73,12 @@ Public Class clsSollRAZermitteln
                     Return rueckgabeStunden
                 End If
 
-                diff_rechnen(vonZeit, bisZeit, fDiff)
+                Try
+                    diff_rechnen(vonZeit, bisZeit, fDiff)
+                Finally
+                    db_pers.CloseDatabase()
+                End Try
                 rueckgabeStunden = fDiff
-                db_pers.CloseDatabase()
                 Return rueckgabeStunden
             End If
         End If
@@ -140,9 +143,12 @@ Public Class clsSollRAZermitteln
                 End If
                 ' diff_rechnen2 adds to its argument, so it must start at 0.
                 fDiff = 0
-                diff_rechnen2(vonZeit, bisZeit, fDiff)
+                Try
+                    diff_rechnen2(vonZeit, bisZeit, fDiff)
+                Finally
+                    db_pers.CloseDatabase()
+                End Try
                 rueckgabeStunden = fDiff
-                db_pers.CloseDatabase()
                 Return rueckgabeStunden
             End If
         End If
@@ -515,20 +521,20 @@ Weiter:     ' Finalen Code ausführen
             ' Prüfen, ob Von-uhrzeit der Rechenhezug grösser ist als eine 'bis'-Zeit aus dem RAZ
             checkeVonzeitGroesserAlsBisRAZ(objFrom, sRSbis1, sRSbis2, sRSbis3, istAllerGroesserBis)
 
-            ' In this branch slot 1's end wins over slot 2 and slot 2 over slot 3, because each
-            ' later assignment overwrites the earlier one.
+            ' In this branch the latest used end slot wins, because slot 3 is assigned last and
+            ' each later assignment overwrites the earlier one.
             If istAllerGroesserBis = True Then
                 If blnRAZ24Uhr = True Then
                     bis = vonZeit.Date() & " 23:59:00 PM"  ' diese Zuweisung ist gültig, wenn im RAZ für Mo-So '00:00' hinterlegt ist
                 Else
-                    If sRSbis3 <> "00:00" Then
-                        bis = vonZeit.Date() & " " & sRSbis3 & ":00 PM"
+                    If sRSbis1 <> "00:00" Then
+                        bis = vonZeit.Date() & " " & sRSbis1 & ":00"
                     End If
                     If sRSbis2 <> "00:00" Then
-                        bis = vonZeit.Date() & " " & sRSbis2 & ":00 PM" ' wird im RAZ keine Uhrzeit im Bis1-Feld eingetragen, sondern 'bis2'-feld, dann nimm die 'bis2'-Uhrzeit als Referenz
+                        bis = vonZeit.Date() & " " & sRSbis2 & ":00"
                     End If
-                    If sRSbis1 <> "00:00" Then
-                        bis = vonZeit.Date() & " " & sRSbis1 & ":00 PM" ' wird im RAZ eine Uhrzeit im Bis1-Feld angegeben, dann wird diese als Referenz verwendet. Bis2 gänzlich ignoriert
+                    If sRSbis3 <> "00:00" Then
+                        bis = vonZeit.Date() & " " & sRSbis3 & ":00"
                     End If
                 End If
                 GoTo DiffBerechnen
@@ -560,13 +566,12 @@ Weiter:     ' Finalen Code ausführen
             End If
         End If
 
-        ' The end time is tested here. If it lies before some scheduled start, the start is kept
-        ' as given, truncated to whole minutes.
+        ' The end time is tested here. If it lies before some scheduled start, the start is first
+        ' taken as given, truncated to whole minutes. Start and end are then clamped below.
         checkeVonzeitKleinerVonRAZ(objTo, tag, sRSvon2, sRSvon3, istAllerKleinerVon)
         If istAllerKleinerVon = True Then
             von = vonZeit.Date & " " & Format(objFrom.Hours, "00") & ":" & Format(objFrom.Minutes, "00")
-        Else
-            If objTo.Hours = 23 And objTo.Minutes = 59 And objTo.Seconds = 33 Then
+        End If
                 monat = ""
                 jahr = ""
 
@@ -627,8 +632,6 @@ Weiter:     ' Finalen Code ausführen
                         von = vonZeit.Date() & " " & monat
                     End If
                 End If
-            End If
-        End If
 
 
 DiffBerechnen:
@@ -642,9 +645,10 @@ DiffBerechnen:
         End If
 
 
-        ' Reversed von and bis give the same positive hours as the forward pair.
+        ' A start after the end gives 0 hours, with no pause deducted.
         If siDiffNeu < 0 Then
-            siDiffNeu = siDiffNeu * -1
+            siDiffNeu = 0
+            PauseMinuten = 0
         End If
 
         ' Example: 07:00 to 16:00 is 540 minutes. Minus a 30-minute pause that leaves 510, so the
