@@ -97,11 +97,11 @@ Friend Class clsConnectorBasis
         For Each piProp In Props
             For i = i2 To k + i2 - 1
                 Dim i3 As Integer = i \ k
-                If piProp.CanRead And Props_2(i).CanRead And Props_2(i).CanWrite Then
-                    If piProp.Name = Props_2(i).Name Then
+                If piProp.CanRead And Props_2(i Mod k).CanRead And Props_2(i Mod k).CanWrite Then
+                    If piProp.Name = Props_2(i Mod k).Name Then
                         ' Each input property is matched by name only. Values are passed as they
                         ' are, so reference-type members end up shared between the two objects.
-                        Props_2(i).SetValue(oOutput, piProp.GetValue(oInput, Nothing), Nothing)
+                        Props_2(i Mod k).SetValue(oOutput, piProp.GetValue(oInput, Nothing), Nothing)
                         Exit For
                     End If
                 End If
@@ -117,8 +117,8 @@ Friend Class clsConnectorBasis
         For Each fiFiel In fields
             For i = i2 To k + i2 - 1
                 Dim i3 As Integer = i \ k
-                If fiFiel.Name = fields_2(i).Name Then
-                    fields_2(i).SetValue(oOutput, fiFiel.GetValue(oInput))
+                If fiFiel.Name = fields_2(i Mod k).Name Then
+                    fields_2(i Mod k).SetValue(oOutput, fiFiel.GetValue(oInput))
                     Exit For
                 End If
 
@@ -167,9 +167,9 @@ Friend Class clsConnectorBasis
         For Each piProp In Props
             For i = i2 To k + i2 - 1
                 Dim i3 As Integer = i \ k
-                If piProp.CanRead And Props_2(i).CanRead And Props_2(i).CanWrite Then
-                    If piProp.Name = Props_2(i).Name Then
-                        Props_2(i).SetValue(oOutput, piProp.GetValue(oInput, Nothing), Nothing)
+                If piProp.CanRead And Props_2(i Mod k).CanRead And Props_2(i Mod k).CanWrite Then
+                    If piProp.Name = Props_2(i Mod k).Name Then
+                        Props_2(i Mod k).SetValue(oOutput, piProp.GetValue(oInput, Nothing), Nothing)
                         Exit For
                     End If
                 End If
@@ -185,8 +185,8 @@ Friend Class clsConnectorBasis
         For Each fiFiel In fields
             For i = i2 To k + i2 - 1
                 Dim i3 As Integer = i \ k
-                If fiFiel.Name = fields_2(i).Name Then
-                    fields_2(i).SetValue(oOutput, fiFiel.GetValue(oInput), Nothing)
+                If fiFiel.Name = fields_2(i Mod k).Name Then
+                    fields_2(i Mod k).SetValue(oOutput, fiFiel.GetValue(oInput), Nothing)
                     i2 = i + 1
                     Exit For
                 End If
