@@ -89,7 +89,13 @@ Partial Public Class clsTermine
         Try
             rsTermine.SQL(sSQL, "findTermineNeu", intDBErrVal, 0)
         Catch ex
+            objDBConn.Dispose()
+            Return False
         End Try
+        If intDBErrVal <> 0 Then
+            objDBConn.Dispose()
+            Return False
+        End If
 
         If rsTermine.RecordCount() = 0 Then
             m_Zaehler = 0
