@@ -61,10 +61,19 @@ Partial Public Class clsTermine
     DBConn = Nothing
 
     conndb.OpenDatabase(TerminDBPfad, ErrNr)
+    If ErrNr <> 0 Then
+      conndb.Dispose()
+      Return (False)
+    End If
 
     rsTermine.Database = conndb
 
     rsTermine.SQL(SuchString, "findTermine", ErrNr)
+    If ErrNr <> 0 Then
+      rsTermine = Nothing
+      conndb.Dispose()
+      Return (False)
+    End If
 
     If rsTermine.RecordCount = 0 Then
       m_Zaehler = 0
@@ -126,10 +135,18 @@ Partial Public Class clsTermine
 
 
     conndb.OpenDatabase(TerminDBPfad, ErrNr)
+    If ErrNr <> 0 Then
+      conndb.Dispose()
+      Return (False)
+    End If
 
     rsTermine.Database = conndb
 
     rsTermine.SQL(SuchString, "findTermine", ErrNr)
+    If ErrNr <> 0 Then
+      conndb.Dispose()
+      Return (False)
+    End If
 
     If rsTermine.RecordCount = 0 Then
       m_Zaehler = 0
@@ -191,10 +208,18 @@ Partial Public Class clsTermine
 
 
     conndb.OpenDatabase(TerminDBPfad, ErrNr)
+    If ErrNr <> 0 Then
+      conndb.Dispose()
+      Return (False)
+    End If
 
     rsTermine.Database = conndb
 
     rsTermine.SQL(SuchString, "findTermine", ErrNr)
+    If ErrNr <> 0 Then
+      conndb.Dispose()
+      Return (False)
+    End If
 
 
     If rsTermine.RecordCount = 0 Then
@@ -275,10 +300,18 @@ Partial Public Class clsTermine
 
 
     conndb.OpenDatabase(TerminDBPfad, ErrNr)
+    If ErrNr <> 0 Then
+      conndb.Dispose()
+      Return (False)
+    End If
 
     rsTermine.Database = conndb
 
     rsTermine.SQL(SuchString, "findTermine", ErrNr)
+    If ErrNr <> 0 Then
+      conndb.Dispose()
+      Return (False)
+    End If
 
 
     If rsTermine.RecordCount = 0 Then
@@ -341,10 +374,18 @@ Partial Public Class clsTermine
     DBConn = Nothing
 
     conndb.OpenDatabase(TerminDBPfad, ErrNr)
+    If ErrNr <> 0 Then
+      conndb.Dispose()
+      Return (False)
+    End If
 
     rsTermine.Database = conndb
 
     rsTermine.SQL(SuchString, "findTermine", ErrNr)
+    If ErrNr <> 0 Then
+      conndb.Dispose()
+      Return (False)
+    End If
 
 
     If rsTermine.RecordCount = 0 Then
@@ -425,10 +466,18 @@ Partial Public Class clsTermine
     DBConn = Nothing
 
     conndb.OpenDatabase(TerminDBPfad, ErrNr)
+    If ErrNr <> 0 Then
+      conndb.Dispose()
+      Return (False)
+    End If
 
     rsTermine.Database = conndb
 
     rsTermine.SQL(SuchString, "findTermine", ErrNr)
+    If ErrNr <> 0 Then
+      conndb.Dispose()
+      Return (False)
+    End If
 
     If rsTermine.RecordCount = 0 Then
       m_Zaehler = 0
@@ -468,8 +517,8 @@ Partial Public Class clsTermine
 
   ''' <summary>
   ''' Loads bookings whose Status is neither '4' nor '5' and that overlap Firstdate..LastDate, using
-  ''' the same inclusive overlap rule as FindUeberschneidungen. Returns False only when the
-  ''' personnel lookup fails.
+  ''' the same inclusive overlap rule as FindUeberschneidungen. Returns False when the personnel
+  ''' lookup, opening the database or the query fails.
   ''' </summary>
   Public Function FindunerledigteTermine(ByVal Benutzerkuerzel As String, ByVal Firstdate As Date, ByVal LastDate As Date) As Boolean
 
@@ -525,6 +574,7 @@ Partial Public Class clsTermine
 
       If ErrNrPers <> 0 Then
         MsgBox("Datenbank öffnen - - Fehler")
+        conB.Dispose()
         Return (False)
       End If
 
@@ -537,12 +587,14 @@ Partial Public Class clsTermine
         ErrorLog(ex, "Fehler beim laden des korresb. Benutzers (LOAD) [frmgantt]",
                  enuLogType.Full, enuMessageType.MessageAndError, MessageBoxIcon.Exclamation, LoginInfo,
                  AppPath, "Monteursteuerung.log")
+        conB.Dispose()
         Return (False)
       End Try
 
 
       If ErrNrPers <> 0 Then
         MsgBox("Daten abfragen - - Fehler")
+        conB.Dispose()
         Return (False)
       End If
 
@@ -604,6 +656,10 @@ Partial Public Class clsTermine
     DBConn = Nothing
 
     conndb.OpenDatabase(TerminDBPfad, ErrNr)
+    If ErrNr <> 0 Then
+      conndb.Dispose()
+      Return (False)
+    End If
 
     rsTermine.Database = conndb
 
@@ -612,6 +668,10 @@ Partial Public Class clsTermine
     Catch ex As Exception
 
     End Try
+    If ErrNr <> 0 Then
+      conndb.Dispose()
+      Return (False)
+    End If
 
 
     Dim i As Integer
