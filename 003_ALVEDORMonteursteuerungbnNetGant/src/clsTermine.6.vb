@@ -48,6 +48,7 @@ Partial Public Class clsTermine
             End Try
             If lngError <> 0 Then
                 MsgBox("Datenbank öffnen - - Fehler")
+                objUserDb.Dispose()
                 Exit Function
             End If
 
@@ -58,10 +59,12 @@ Partial Public Class clsTermine
                 objUserRs.SQL("SELECT Personal.BenutzerID,Personal.PersonalNr,Personal.Name FROM Personal where Personal.BenutzerID = '" & Replace(Benutzerkuerzel, "'", "''") & "'", "Getper", lngError, 0)
             Catch e As Exception
                 ErrorLog(e, "Fehler beim laden des korresb. Benutzers (LOAD) [frmgantt]", modErrorLog.enuLogType.Full, modErrorLog.enuMessageType.MessageAndError, System.Windows.Forms.MessageBoxIcon.Exclamation, LoginInfo, AppPath, "Monteursteuerung.log")
+                objUserDb.Dispose()
                 Exit Function
             End Try
             If lngError <> 0 Then
                 MsgBox("Daten abfragen - - Fehler")
+                objUserDb.Dispose()
                 Exit Function
             End If
             '***An dieser Stelle Abfrage auf leeren Recordset
@@ -108,7 +111,14 @@ Partial Public Class clsTermine
         Try
             objAuftr.SQL(curSQL, "findTermineNeu", sword, 0)
         Catch ex As Exception
+            ErrorLog(ex, "Fehler beim laden der Termine (FindunerledigteTermine) [clsTermine]", modErrorLog.enuLogType.Full, modErrorLog.enuMessageType.MessageAndError, System.Windows.Forms.MessageBoxIcon.Exclamation, LoginInfo, AppPath, "Monteursteuerung.log")
+            objconndb.Dispose()
+            Exit Function
         End Try
+        If sword <> 0 Then
+            objconndb.Dispose()
+            Exit Function
+        End If
 
         count = objAuftr.RecordCount
         sword = 0
@@ -145,6 +155,10 @@ Partial Public Class clsTermine
         Call objconndb.OpenDatabase(sDBNAME, sword, False, "", "")
         objAuftr.Database = objconndb
         objAuftr.SQL(sSQL, "findTermine", sword, 0)
+        If sword <> 0 Then
+            objconndb.Dispose()
+            Return False
+        End If
 
         If objAuftr.RecordCount = 0 Then
             m_Zaehler = 0
@@ -194,6 +208,10 @@ Partial Public Class clsTermine
 
         objAuftr.Database = objconndb
         objAuftr.SQL(sSQL, "findTermine", sword, 0)
+        If sword <> 0 Then
+            objconndb.Dispose()
+            Exit Function
+        End If
 
         If objAuftr.RecordCount = 0 Then
             m_Zaehler = 0
@@ -246,12 +264,14 @@ Partial Public Class clsTermine
             objTermin.Init(AppPath, LoginInfo, BenutztEigeneGrdDaten, DemoVersion)
             objTermin.Find(objTerminID)
         Catch ex As Exception
+            ErrorLog(ex, "Fehler beim laden des Termines (delete) [clsTermine]", modErrorLog.enuLogType.Full, modErrorLog.enuMessageType.MessageAndError, System.Windows.Forms.MessageBoxIcon.Exclamation, LoginInfo, AppPath, "Monteursteuerung.log")
+            Exit Function
         End Try
 
         'Neuer Code 06.12.16
+        Dim objconn As bnNETDBConnect.DBConnect = Nothing
+        Dim objconndb As bnNETDbConn.clsConnDB = Nothing
         Try
-            Dim objconn As bnNETDBConnect.DBConnect
-            Dim objconndb As bnNETDbConn.clsConnDB
             Dim objAuftr As bnNETDbConn.clsConnRS
             Dim lngError As Short
             Dim sSQL As String
@@ -274,6 +294,11 @@ Partial Public Class clsTermine
 
             objAuftr.Database = objconndb
             objAuftr.SQL(sSQL, "Delete", lngError, 0)
+            If lngError <> 0 Then
+                objconndb.Dispose()
+                objconn.Dispose()
+                Exit Function
+            End If
 
             If objTermin.Count > 0 Then
 
@@ -309,10 +334,14 @@ Partial Public Class clsTermine
             objconndb.CloseDatabase()
             objconndb = Nothing
             objAuftr = Nothing
+            objconn.Dispose()
 
             Return True
 
         Catch e As Exception
+            ErrorLog(e, "Fehler beim löschen des Termines (delete) [clsTermine]", modErrorLog.enuLogType.Full, modErrorLog.enuMessageType.MessageAndError, System.Windows.Forms.MessageBoxIcon.Exclamation, LoginInfo, AppPath, "Monteursteuerung.log")
+            If objconndb IsNot Nothing Then objconndb.Dispose()
+            If objconn IsNot Nothing Then objconn.Dispose()
         End Try
     End Function
 
@@ -324,9 +353,9 @@ Partial Public Class clsTermine
         End If
 
         DeleteSerie = False
+        Dim objconndb As bnNETDbConn.clsConnDB = Nothing
         Try
             Dim objconn As bnNETDBConnect.DBConnect
-            Dim objconndb As bnNETDbConn.clsConnDB
             Dim objAuftr As bnNETDbConn.clsConnRS
             Dim lngError As Short
             Dim sSQL As String
@@ -361,6 +390,7 @@ Partial Public Class clsTermine
         Catch e As Exception
             ErrorLog(e, "Fehler beim löschen des Termines (delete) [clsTermine]", modErrorLog.enuLogType.Full, modErrorLog.enuMessageType.MessageAndError, System.Windows.Forms.MessageBoxIcon.Exclamation, LoginInfo, AppPath, "Monteursteuerung.log")
             DeleteSerie = False
+            If objconndb IsNot Nothing Then objconndb.Dispose()
         End Try
     End Function
 
@@ -460,6 +490,8 @@ Partial Public Class clsTermine
             objTermine.Update()
         Catch ex As Exception
             ErrorLog(ex, "Fehler beim rst Update (AddNew) [clsTermine]", modErrorLog.enuLogType.Full, modErrorLog.enuMessageType.MessageAndError, System.Windows.Forms.MessageBoxIcon.Exclamation, LoginInfo, AppPath, "Monteursteuerung.log")
+            objUserDb.Dispose()
+            Exit Function
         End Try
         objTermin.TerminID = objTermine.Field("TerminID")
 
