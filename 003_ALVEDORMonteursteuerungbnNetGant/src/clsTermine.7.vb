@@ -63,105 +63,117 @@ Partial Public Class clsTermine
             DBConn.OpenDatabase(sServer, ret)
         Catch ex As Exception
             ErrorLog(ex, "Fehler beim öffnen der Datenbank (Save) [clsTermine]", enuLogType.Full, enuMessageType.MessageAndError, MessageBoxIcon.Exclamation, LoginInfo, AppPath, "Monteursteuerung.log")
+            DBConn.Dispose()
+            Exit Function
         End Try
+        If ret <> 0 Then
+            DBConn.Dispose()
+            Exit Function
+        End If
         RS.Database = DBConn
-        RS.SQL(SQLString, "save", ret)
+        Try
+            RS.SQL(SQLString, "save", ret)
 
-        Select Case "6"
-            Case "6"
+            Select Case "6"
+                Case "6"
 
-                RS.Edit()
-                RS.Field("Art") = objTermin.Art
+                    RS.Edit()
+                    RS.Field("Art") = objTermin.Art
 
-                ' The "O" default is also set on the caller's objTermin, not only in the row.
-                If objTermin.Typ Is Nothing Then
-                    objTermin.Typ = "O"
-                End If
-                RS.Field("Typ") = objTermin.Typ
+                    ' The "O" default is also set on the caller's objTermin, not only in the row.
+                    If objTermin.Typ Is Nothing Then
+                        objTermin.Typ = "O"
+                    End If
+                    RS.Field("Typ") = objTermin.Typ
 
-                RS.Field("Status") = objTermin.Status
-                RS.Field("TypNr") = objTermin.TypNr
-                RS.Field("TerminArt") = objTermin.TerminArt
-                ' True is written here. False is written in the Try below, where an error is
-                ' ignored. Either way WV is always attempted.
-                If objTermin.WV = False Then
-                Else
-                    RS.Field("WV") = objTermin.WV
-                End If
-                Try
+                    RS.Field("Status") = objTermin.Status
+                    RS.Field("TypNr") = objTermin.TypNr
+                    RS.Field("TerminArt") = objTermin.TerminArt
+                    ' True is written here. False is written in the Try below, where an error is
+                    ' ignored. Either way WV is always attempted.
                     If objTermin.WV = False Then
+                    Else
                         RS.Field("WV") = objTermin.WV
                     End If
-                Catch
+                    Try
+                        If objTermin.WV = False Then
+                            RS.Field("WV") = objTermin.WV
+                        End If
+                    Catch
 
-                End Try
+                    End Try
 
-                RS.Field("Kurzbezeichnung") = objTermin.Kurzbezeichnung
-                RS.Field("Beschreibung") = objTermin.Beschreibung
-                RS.Field("TerminDauertermin") = objTermin.TerminDauertermin
-                RS.Field("Adresse") = objTermin.Adresse
-                RS.Field("WartMK") = objTermin.WartMK
-                RS.Field("WartTerminNr") = objTermin.WartTerminNr
-                ' The zero date means no time was given. In that case TerminVon and TerminBis both
-                ' keep their stored values, and TerminBis is never written on its own.
-                If objTermin.TerminVon = #12:00:00 AM# Then
-                Else
-                    RS.Field("TerminVon") = objTermin.TerminVon
-                    RS.Field("TerminBis") = objTermin.TerminBis
-                End If
-
-                ' A zero WVDatum leaves the stored follow-up date unchanged.
-                If objTermin.WVDatum = #12:00:00 AM# Then
-                Else
-                    RS.Field("WVDatum") = objTermin.WVDatum
-                End If
-
-
-                RS.Field("Private") = objTermin.Privat
-                RS.Field("InternExtern") = objTermin.InternExtern
-
-                RS.Field("BStatus") = objTermin.BStatus
-                RS.Field("BTyp") = objTermin.BTyp
-                RS.Field("TerminSerieID") = objTermin.TerminSerieID
-                RS.Field("PictureIndex") = objTermin.PictureIndex
-                RS.Field("IDSERIE") = objTermin.IDSerie
-                RS.Field("ausSerieentfernt") = objTermin.ausSerieEntfernt
-                ' RAZ is reset to 0 on every save. An error writing it is ignored, so the rest of
-                ' the row is still saved.
-                Try
-                    RS.Field("RAZ") = 0
-                Catch
-                End Try
-                ' A missing user is stored as an empty string, not as NULL.
-                If BenutzerID = Nothing Then
-                    RS.Field("Edituser") = ""
-                Else
-                    RS.Field("Edituser") = BenutzerID
-                End If
-                RS.Field("Editdate") = Now
-                ' The reminder fields share one Try, so an error on one skips the ones after it.
-                ' RS.Update still runs.
-                Try
-                    RS.Field("KundenterminerinnerungAktiv") = objTermin.KundenterminerinnerungAktiv
-                    RS.Field("KundenterminerinnerungArt") = objTermin.KundenterminerinnerungArt
-                    RS.Field("KundenterminerinnerungEmpfaenger") = objTermin.KundenterminerinnerungEmpfaenger
-                    ' The reminder date is only written when it is set. A zero date keeps the
-                    ' stored value.
-                    If objTermin.KundenterminerinnerungDatum <> CDate("#12:00:00 AM#") Then
-                        RS.Field("KundenterminerinnerungDatum") = objTermin.KundenterminerinnerungDatum
+                    RS.Field("Kurzbezeichnung") = objTermin.Kurzbezeichnung
+                    RS.Field("Beschreibung") = objTermin.Beschreibung
+                    RS.Field("TerminDauertermin") = objTermin.TerminDauertermin
+                    RS.Field("Adresse") = objTermin.Adresse
+                    RS.Field("WartMK") = objTermin.WartMK
+                    RS.Field("WartTerminNr") = objTermin.WartTerminNr
+                    ' The zero date means no time was given. In that case TerminVon and TerminBis both
+                    ' keep their stored values, and TerminBis is never written on its own.
+                    If objTermin.TerminVon = #12:00:00 AM# Then
+                    Else
+                        RS.Field("TerminVon") = objTermin.TerminVon
+                        RS.Field("TerminBis") = objTermin.TerminBis
                     End If
-                    RS.Field("KundenterminerinnerungErfolgreichVersendet") = objTermin.KundenterminerinnerungErfolgreichVersendet
-                Catch
-                End Try
-                RS.Update()
-                Save = True
 
-            Case Else
-                Save = False
-                RS = Nothing
-                DBConn.Dispose()
-                Exit Function
-        End Select
+                    ' A zero WVDatum leaves the stored follow-up date unchanged.
+                    If objTermin.WVDatum = #12:00:00 AM# Then
+                    Else
+                        RS.Field("WVDatum") = objTermin.WVDatum
+                    End If
+
+
+                    RS.Field("Private") = objTermin.Privat
+                    RS.Field("InternExtern") = objTermin.InternExtern
+
+                    RS.Field("BStatus") = objTermin.BStatus
+                    RS.Field("BTyp") = objTermin.BTyp
+                    RS.Field("TerminSerieID") = objTermin.TerminSerieID
+                    RS.Field("PictureIndex") = objTermin.PictureIndex
+                    RS.Field("IDSERIE") = objTermin.IDSerie
+                    RS.Field("ausSerieentfernt") = objTermin.ausSerieEntfernt
+                    ' RAZ is reset to 0 on every save. An error writing it is ignored, so the rest of
+                    ' the row is still saved.
+                    Try
+                        RS.Field("RAZ") = 0
+                    Catch
+                    End Try
+                    ' A missing user is stored as an empty string, not as NULL.
+                    If BenutzerID = Nothing Then
+                        RS.Field("Edituser") = ""
+                    Else
+                        RS.Field("Edituser") = BenutzerID
+                    End If
+                    RS.Field("Editdate") = Now
+                    ' The reminder fields share one Try, so an error on one skips the ones after it.
+                    ' RS.Update still runs.
+                    Try
+                        RS.Field("KundenterminerinnerungAktiv") = objTermin.KundenterminerinnerungAktiv
+                        RS.Field("KundenterminerinnerungArt") = objTermin.KundenterminerinnerungArt
+                        RS.Field("KundenterminerinnerungEmpfaenger") = objTermin.KundenterminerinnerungEmpfaenger
+                        ' The reminder date is only written when it is set. A zero date keeps the
+                        ' stored value.
+                        If objTermin.KundenterminerinnerungDatum <> CDate("#12:00:00 AM#") Then
+                            RS.Field("KundenterminerinnerungDatum") = objTermin.KundenterminerinnerungDatum
+                        End If
+                        RS.Field("KundenterminerinnerungErfolgreichVersendet") = objTermin.KundenterminerinnerungErfolgreichVersendet
+                    Catch
+                    End Try
+                    RS.Update()
+                    Save = True
+
+                Case Else
+                    Save = False
+                    RS = Nothing
+                    DBConn.Dispose()
+                    Exit Function
+            End Select
+        Catch
+            RS = Nothing
+            DBConn.Dispose()
+            Throw
+        End Try
         RS = Nothing
         DBConn.Dispose()
     End Function
@@ -197,7 +209,13 @@ Partial Public Class clsTermine
             DBConn.OpenDatabase(sServer, ret)
         Catch ex As Exception
             ErrorLog(ex, "Fehler beim öffnen der Datenbank (Save) [clsTermine]", enuLogType.Full, enuMessageType.MessageAndError, MessageBoxIcon.Exclamation, LoginInfo, AppPath, "Monteursteuerung.log")
+            DBConn.Dispose()
+            Exit Function
         End Try
+        If ret <> 0 Then
+            DBConn.Dispose()
+            Exit Function
+        End If
         RS.Database = DBConn
         RS.SQL(SQLString, "save", ret)
 
@@ -297,7 +315,13 @@ Partial Public Class clsTermine
             DBConn.OpenDatabase(sServer, ret)
         Catch ex As Exception
             ErrorLog(ex, "Fehler beim öffnen der Datenbank (Save Anzeige) [clsTermine]", enuLogType.Full, enuMessageType.MessageAndError, MessageBoxIcon.Exclamation, LoginInfo, AppPath, "Monteursteuerung.log")
+            DBConn.Dispose()
+            Exit Function
         End Try
+        If ret <> 0 Then
+            DBConn.Dispose()
+            Exit Function
+        End If
         RS.Database = DBConn
         RS.SQL(SQLString, "save", ret)
 
@@ -389,7 +413,13 @@ Partial Public Class clsTermine
             DBConn.OpenDatabase(sServer, ret)
         Catch ex As Exception
             ErrorLog(ex, "Fehler beim öffnen der Datenbank (SaveAnzeigeGantt) [clsTermine]", enuLogType.Full, enuMessageType.MessageAndError, MessageBoxIcon.Exclamation, LoginInfo, AppPath, "Monteursteuerung.log")
+            DBConn.Dispose()
+            Exit Function
         End Try
+        If ret <> 0 Then
+            DBConn.Dispose()
+            Exit Function
+        End If
         RS.Database = DBConn
         RS.SQL(SQLString, "save", ret)
 
@@ -593,53 +623,58 @@ Partial Public Class clsTermine
         sPfad = Connect.GetDBPfad(DBArten.AlvedorTerminMonteur)
         Connect.Dispose()
         Connect = Nothing
-        ' Opening and querying are not wrapped in Try here, so their exceptions reach the caller.
-        ' Otherwise the function always returns True.
-        db.OpenDatabase(sPfad, ret)
-        rs.Database = db
-        rs.SQL(sSQL, "findTermine", ret)
+        ' Exceptions from opening and querying reach the caller. Otherwise the function always
+        ' returns True.
+        Try
+            db.OpenDatabase(sPfad, ret)
+            rs.Database = db
+            rs.SQL(sSQL, "findTermine", ret)
 
-        AltesDatum = -1
-        ' With no rows, m_Zaehler becomes 0, but m_ArrTermine keeps whatever it already holds.
-        If rs.RecordCount = 0 Then
-            Me.m_Zaehler = 0
-        Else
-            i = 0
-            Do Until rs.EOF()
+            AltesDatum = -1
+            ' With no rows, m_Zaehler becomes 0, but m_ArrTermine keeps whatever it already holds.
+            If rs.RecordCount = 0 Then
+                Me.m_Zaehler = 0
+            Else
+                i = 0
+                m_ArrTermine = Nothing
+                Do Until rs.EOF()
 
-                ' Only the first row of each series is stored, so this relies on the ORDER BY
-                ' putting rows of the same IDSERIE next to each other. In the -3/-4 lists that row
-                ' is the lowest TerminID of each series. For a single series, only the one row
-                ' with the earliest TerminBis after the given date is kept.
-                If AltesDatum <> CInt(rs.Field("IDSERIE")) Then
-                    AltesDatum = rs.Field("IDSERIE")
-                    If m_ArrTermine Is Nothing Then
-                        ReDim m_ArrTermine(0)
-                    Else
-                        ' The array grows by one slot per new series, keeping earlier entries.
-                        ReDim Preserve m_ArrTermine(m_ArrTermine.Length)
+                    ' Only the first row of each series is stored, so this relies on the ORDER BY
+                    ' putting rows of the same IDSERIE next to each other. In the -3/-4 lists that row
+                    ' is the lowest TerminID of each series. For a single series, only the one row
+                    ' with the earliest TerminBis after the given date is kept.
+                    If AltesDatum <> CInt(rs.Field("IDSERIE")) Then
+                        AltesDatum = rs.Field("IDSERIE")
+                        If m_ArrTermine Is Nothing Then
+                            ReDim m_ArrTermine(0)
+                        Else
+                            ' The array grows by one slot per new series, keeping earlier entries.
+                            ReDim Preserve m_ArrTermine(m_ArrTermine.Length)
+                        End If
+                        MTL = New clsTermin
+                        Me.FillTermin(MTL, rs)
+                        ' In the list modes, the series pattern, start and end have no fields of their
+                        ' own on clsTermin. They are carried in TerminDauertermin, BenutzerIDCre and
+                        ' BenutzerIDEdit, and readers of these lists must take them from there.
+                        If TerminSerienID = -3 Or TerminSerienID = -4 Then
+                            MTL.TerminDauertermin = rs.Field("SerienMuster")
+                            MTL.BenutzerIDCre = rs.Field("Beginn")
+                            MTL.BenutzerIDEdit = rs.Field("Ende")
+                        End If
+                        m_ArrTermine(i) = MTL
+                        i += 1
+
                     End If
-                    MTL = New clsTermin
-                    Me.FillTermin(MTL, rs)
-                    ' In the list modes, the series pattern, start and end have no fields of their
-                    ' own on clsTermin. They are carried in TerminDauertermin, BenutzerIDCre and
-                    ' BenutzerIDEdit, and readers of these lists must take them from there.
-                    If TerminSerienID = -3 Or TerminSerienID = -4 Then
-                        MTL.TerminDauertermin = rs.Field("SerienMuster")
-                        MTL.BenutzerIDCre = rs.Field("Beginn")
-                        MTL.BenutzerIDEdit = rs.Field("Ende")
-                    End If
-                    m_ArrTermine(i) = MTL
-                    i += 1
-
-                End If
-                rs.MoveNext()
-            Loop
-            ' m_Zaehler is the number of series stored by this call, one per distinct IDSERIE.
-            Me.m_Zaehler = i
-        End If
-        rs = Nothing
-        db.Dispose()
+                    rs.MoveNext()
+                Loop
+                ' m_Zaehler is the number of series stored by this call, one per distinct IDSERIE.
+                Me.m_Zaehler = i
+            End If
+        Finally
+            rs.Dispose()
+            rs = Nothing
+            db.Dispose()
+        End Try
         Return True
 
     End Function
