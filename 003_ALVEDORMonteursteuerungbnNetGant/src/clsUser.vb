@@ -86,6 +86,7 @@ Option Explicit On
                     ' message and returns an empty name.
                     If Laenge <> 0 Then
                         MsgBox("Datenbank öffnen - - Fehler")
+                        db.Dispose()
                         Return ""
                     End If
 
@@ -98,11 +99,13 @@ Option Explicit On
                     Catch exp As Exception
 
                         ErrorLog(exp, "Fehler beim abstellen des SQL Befehls (PersName) [frmGanttTermine]", enuLogType.Full, enuMessageType.MessageAndError, MessageBoxIcon.Exclamation, LoginInfo, AppPath, "Monteursteuerung.log")
+                        db.Dispose()
                         Return ""
                     End Try
 
                     If Laenge <> 0 Then
                         MsgBox("Daten abfragen - - Fehler")
+                        db.Dispose()
                         Return ""
                     End If
 
@@ -147,6 +150,7 @@ Option Explicit On
 
                     If LenSQL <> 0 Then
                         MsgBox("Datenbank öffnen - - Fehler")
+                        dbSQL.Dispose()
                         Return ""
                     End If
 
@@ -160,11 +164,13 @@ Option Explicit On
                     Catch exp As Exception
 
                         ErrorLog(exp, "Fehler beim abstellen des SQL Befehls (UserName) [frmGanttTermine]", enuLogType.Full, enuMessageType.MessageAndError, MessageBoxIcon.Exclamation, LoginInfo, AppPath, "Monteursteuerung.log")
+                        dbSQL.Dispose()
                         Return ""
                     End Try
 
                     If LenSQL <> 0 Then
                         MsgBox("Daten abfragen - - Fehler")
+                        dbSQL.Dispose()
                         Return ""
                     End If
 
@@ -181,7 +187,6 @@ Option Explicit On
                                 strname = CStr(rsSQL.Field("Vorname")) & " " & CStr(rsSQL.Field("Nachname"))
                             End If
 
-                            i += 1
                             rsSQL.MoveNext(1)
                         Next
                     End If
