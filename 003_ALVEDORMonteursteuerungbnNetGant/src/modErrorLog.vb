@@ -76,7 +76,7 @@ Module modErrorLog
                 Case enuLogType.Full ' detaillierte Fehlermeldung
                     sLogEntry = sLogEntry & sMessage & vbNewLine & oError.ToString & vbNewLine & _
                     vbNewLine & "Komponente:" & vbNewLine & oError.Source & vbNewLine & _
-                    vbNewLine & "Prozedur:" & vbNewLine & oError.TargetSite.ToString & vbNewLine & _
+                    vbNewLine & "Prozedur:" & vbNewLine & Convert.ToString(oError.TargetSite) & vbNewLine & _
                     vbNewLine & "Aufrufliste:" & vbNewLine & oError.StackTrace
 
             End Select
