@@ -18,7 +18,7 @@ Module modGetUserRights
 
 
             If VB.Trim(Mid(strUserRights, ProgrammTeil + 2, 1)) = "" Then
-                GetUserRights = 3
+                GetUserRights = 0
                 Exit Function
             Else
                 GetUserRights = Val(Mid(strUserRights, ProgrammTeil + 2, 1))
