@@ -130,9 +130,9 @@ Public Class Kontakte
 
       'Nächste Kontaktid anfordern
       nCount = 1
-      ' An id of -1 means not yet saved, so the next free id is requested, while a preset id is
-      ' kept. Each pass then checks that no record with that id exists. nCount starts at 1 and
-      ' the check fires when it reaches 10, so the loop gives up with -1 after 9 passes.
+      ' An id of -1 means not yet saved, so the next free id is requested, while a free preset id
+      ' is kept. Each pass checks that no record with that id exists, else resets it to -1. nCount
+      ' starts at 1 and the check fires at 10, so the loop gives up with -1 after 9 passes.
       Do
         If oNewKontakt.KontaktID = -1 Then
           If Not .QueryKontaktIdNext() Then
@@ -160,6 +160,7 @@ Public Class Kontakte
           End If
           Return -1
         End If
+        If .rsKontakt.RecordCount > 0 Then oNewKontakt.KontaktID = -1
 
         nCount = nCount + 1
         If nCount = 10 Then
@@ -570,12 +571,12 @@ Public Class Kontakte
 
       If nIndex = -1 Then
         'CleanUp
-        m_nCount = RS.RecordCount
-        ' Count is set before the fill, so if reading fails partway, Count already equals
-        ' RecordCount.
-        ReDim Preserve m_Kontakte(m_nCount - 1)
+        m_nCount = 0
+        ' Count grows with each record read, so if reading fails partway, Count covers only the
+        ' records read.
+        ReDim Preserve m_Kontakte(RS.RecordCount - 1)
         nStart = 0
-        nEnd = m_nCount - 1
+        nEnd = RS.RecordCount - 1
       Else
         nStart = nIndex
         nEnd = nIndex
@@ -611,6 +612,7 @@ Public Class Kontakte
           .TelNrN = RS.Field("TelNrN")
           .AnsprechpartnerID = CInt(RS.Field("AnsprechpartnerId"))
         End With
+        If nIndex = -1 Then m_nCount = nCount + 1
         RS.MoveNext(1)
       Next
 

@@ -119,8 +119,8 @@ Public Class Orte
         nC = 1
         ' Neue OrtId suchen
         Do While True
-            ' A preset id is kept and checked again on every pass. If that id is already taken,
-            ' the search fails at the pass limit instead of replacing it.
+            ' A preset id is kept if free. If that id is already taken, it is reset to -1 below,
+            ' so the next pass fetches a new id.
             If oNewOrt.OrtId = -1 Then
                 If Not m_oAdrSrv.SQL.QueryOrtIdNext() Then
                     If Not bDbAdresseOpen Then
@@ -148,6 +148,7 @@ Public Class Orte
                 End If
                 Return -1
             End If
+            If m_oAdrSrv.SQL.rsOrt.RecordCount > 0 Then oNewOrt.OrtId = -1
             nC = nC + 1
             ' The limit is tested before the free-id test, so the ninth pass returns -1 even if
             ' its candidate is free. At most eight candidates are accepted.
@@ -604,13 +605,13 @@ Public Class Orte
         Dim nBis As Integer
         Try
             If nIndex = -1 Then
-                ' Count is set before reading, so a failure partway leaves Count at RecordCount.
+                ' Count grows with each row read, so a failure partway leaves only those counted.
                 ' Example: RecordCount 3 gives bounds 0 to 2, and slots 0, 1 and 2 are filled in
                 ' row order.
-                m_nCount = RS.RecordCount
-                ReDim Preserve m_Orte(m_nCount - 1)
+                m_nCount = 0
+                ReDim Preserve m_Orte(RS.RecordCount - 1)
                 nC = 0
-                nBis = m_nCount - 1
+                nBis = RS.RecordCount - 1
             Else
                 nC = nIndex
                 nBis = nIndex
@@ -629,6 +630,7 @@ Public Class Orte
                     .Ort = CStr(RS.Field("Ort"))
                     .Typ = CType(CInt(RS.Field("OrtTyp")), Location.LocationType)
                 End With
+                If nIndex = -1 Then m_nCount = nC + 1
                 RS.MoveNext(1)
                 nC += 1
             Loop
