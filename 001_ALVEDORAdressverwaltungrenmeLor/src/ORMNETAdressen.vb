@@ -251,12 +251,12 @@ Public Class Ansprechpartnern
             ' nIndex -1 loads every record into slots 0 to RecordCount - 1. Any other value
             ' fills only that one slot from the current record.
             If nIndex = -1 Then
-                m_nCount = RS.RecordCount
+                m_nCount = 0
                 ' Preserve keeps the placeholder in slot 0, which the Is Nothing check below
                 ' reuses.
-                ReDim Preserve m_Ansprechpartner(m_nCount - 1)
+                ReDim Preserve m_Ansprechpartner(RS.RecordCount - 1)
                 nStart = 0
-                nEnd = m_nCount - 1
+                nEnd = RS.RecordCount - 1
             Else
                 nStart = nIndex
                 nEnd = nIndex
@@ -289,6 +289,7 @@ Public Class Ansprechpartnern
                     ' Each loaded person also loads its own Kontakte, one query per row.
                     .Kontakte.Find(.AnsprechpartnerID)
                 End With
+                If nIndex = -1 Then m_nCount = i + 1
 
                 ' Advances one record per slot. Slot i is filled from the i-th record.
                 RS.MoveNext(1)
