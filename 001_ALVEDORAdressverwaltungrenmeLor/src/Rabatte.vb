@@ -336,8 +336,8 @@ Public Class Rabatte
     End Function
 
     ''' <summary>
-    ''' Replaces the list with all discounts of the address. An empty result and a failed read both
-    ''' return True. False only means the database could not be opened or queried.
+    ''' Replaces the list with all discounts of the address. An empty result returns True. False
+    ''' means the database could not be opened, queried or read.
     ''' </summary>
     Public Function Find(ByVal sAdrNrGes As String) As Boolean
 
@@ -376,12 +376,13 @@ Public Class Rabatte
         End If
 
         If Not RabattDataFromRecordset(m_oAdrSrv.SQL.rsRabatte, -1) Then
+            m_nCount = 0
             If (Not bIsOpen) Then
                 m_oAdrSrv.SQL.rsRabatte = Nothing
                 m_oAdrSrv.SQL.dbAdressen.CloseDatabase()
                 m_oAdrSrv.SQL.dbAdressen = Nothing
             End If
-            Find = True
+            Find = False
             Exit Function
         End If
 
@@ -431,12 +432,13 @@ Public Class Rabatte
         End If
 
         If Not RabattDataFromRecordset(m_oAdrSrv.SQL.rsRabatt, -1) Then
+            m_nCount = 0
             If (Not bIsOpen) Then
                 m_oAdrSrv.SQL.rsRabatt = Nothing
                 m_oAdrSrv.SQL.dbAdressen.CloseDatabase()
                 m_oAdrSrv.SQL.dbAdressen = Nothing
             End If
-            Find = True
+            Find = False
             Exit Function
         End If
 
