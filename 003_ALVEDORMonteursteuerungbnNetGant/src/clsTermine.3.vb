@@ -226,6 +226,10 @@ Partial Public Class clsTermine
             rsObj.SQL((sql), "findTermineNeu", err, 0)
         Catch ex As Exception
         End Try
+        If err <> 0 Then
+            dbObj.Dispose()
+            Return False
+        End If
         If rsObj.RecordCount = 0 Then
             m_Zaehler = 0
         Else
@@ -350,6 +354,10 @@ Partial Public Class clsTermine
                 rsObj.SQL((sql), "findTermineNeu", err, 0)
             Catch ex As Exception
             End Try
+            If err <> 0 Then
+                dbObj.Dispose()
+                Return False
+            End If
             If rsObj.RecordCount = 0 Then
                 m_Zaehler = 0
             Else

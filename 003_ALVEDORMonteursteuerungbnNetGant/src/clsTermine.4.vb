@@ -105,6 +105,10 @@ Partial Public Class clsTermine
             Catch ex As Exception
 
             End Try
+            If retVal <> 0 Then
+                objList.Dispose()
+                Exit Function
+            End If
 
             ' Readers must go by m_Zaehler. When no rows come back the array is not cleared and
             ' still holds the previous lookup's appointments.
@@ -138,7 +142,7 @@ Partial Public Class clsTermine
 
     ''' <summary>
     ''' Loads appointment objterminID.TerminID if its Typ equals Filter and it overlaps the date
-    ''' range. There is no False result; it returns True unless an exception escapes.
+    ''' range. It returns False when the query fails.
     ''' </summary>
     Public Function FindFilter(ByRef objterminID As clsTermin, ByRef Filter As String, ByVal Firstdate As Date, ByVal LastDate As Date) As Boolean
         Dim SQL1 As String
@@ -174,6 +178,10 @@ Partial Public Class clsTermine
 
         rs.Database = objList
         rs.SQL(SQL1, "findTermine", retVal)
+        If retVal <> 0 Then
+            objList.Dispose()
+            Return (False)
+        End If
         If rs.RecordCount = 0 Then
             m_Zaehler = 0
         Else
@@ -203,8 +211,8 @@ Partial Public Class clsTermine
         Dim DBArt As Integer
 
         rs = New bnNETDbConn.clsConnRS
-        ' A TerminID of -1 runs no query, leaves the result list as it was and returns False. This
-        ' is the only way this overload returns False. Above 0 it looks up that one ID; 0 or any
+        ' A TerminID of -1 runs no query, leaves the result list as it was and returns False, as
+        ' a failed query does. Above 0 it looks up that one ID; 0 or any
         ' other negative value searches by the filled-in fields below.
         If objterminID.TerminID = -1 Then
             rs = Nothing
@@ -247,6 +255,10 @@ Partial Public Class clsTermine
 
             rs.Database = objList
             rs.SQL(SQL1, "findTermine", retVal)
+            If retVal <> 0 Then
+                objList.Dispose()
+                Exit Function
+            End If
             If rs.RecordCount = 0 Then
                 m_Zaehler = 0
             Else
@@ -301,6 +313,10 @@ Partial Public Class clsTermine
 
         rs.Database = objList
         rs.SQL(SQL1, "findTermine", retVal)
+        If retVal <> 0 Then
+            objList.Dispose()
+            Return (False)
+        End If
         If rs.RecordCount = 0 Then
             m_Zaehler = 0
         Else
@@ -349,6 +365,10 @@ Partial Public Class clsTermine
 
         rs.Database = objList
         rs.SQL(SQL1, "findTermine", retVal)
+        If retVal <> 0 Then
+            objList.Dispose()
+            Return (False)
+        End If
         If rs.RecordCount = 0 Then
             m_Zaehler = 0
         Else
@@ -410,6 +430,10 @@ Partial Public Class clsTermine
 
         rs.Database = objList
         rs.SQL(SQL1, "findTermine", retVal)
+        If retVal <> 0 Then
+            objList.Dispose()
+            Return (False)
+        End If
         If rs.RecordCount = 0 Then
             m_Zaehler = 0
         Else
@@ -490,9 +514,17 @@ Partial Public Class clsTermine
         connection = Nothing
 
         objList.OpenDatabase(DbPath, retVal, False)
+        If retVal <> 0 Then
+            objList.Dispose()
+            Return (False)
+        End If
 
         rs.Database = objList
         rs.SQL(SQL1, "findTermine", retVal)
+        If retVal <> 0 Then
+            objList.Dispose()
+            Return (False)
+        End If
         If rs.RecordCount = 0 Then
             m_Zaehler = 0
         Else
