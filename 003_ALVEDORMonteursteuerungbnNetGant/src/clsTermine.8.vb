@@ -550,6 +550,7 @@ Partial Public Class clsTermine
 
 
             i = 0
+            m_ArrTermine = Nothing
             Do While Not rs.EOF
                 ' A row with the same IDSerie as the row before is skipped. Because the WHERE
                 ' clause limits the query to one series, at most one entry is added.
