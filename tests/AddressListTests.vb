@@ -88,6 +88,8 @@ Public Class AddressListTests
         Assert.True(oListe.Delete(oListe.IndexFromId(3)))
         Assert.Equal(2, oListe.Count)
         Assert.Equal(0L, m_oDb.Value("SELECT COUNT(*) FROM adrBriefAnreden WHERE BriefAnredeID = 3"))
+        ' A taken ID is raised to the next free one.
+        Assert.Equal(3, oListe.Add(New LetterSalutation With {.BriefAnredeID = 1, .BriefAnredeRaw = "Moin"}))
 
         Dim oAdressen As New Adressen(m_oSrv)
         oAdressen.NewAdresse()
@@ -209,6 +211,8 @@ Public Class AddressListTests
         Assert.True(oListe.Delete(0))
         Assert.Equal(0, oListe.Count)
         Assert.Equal(0L, m_oDb.Value("SELECT COUNT(*) FROM adrSelekts WHERE SelektID = 2"))
+        ' A taken ID gives way to a new one.
+        Assert.Equal(4, oListe.Add(New Selection With {.SelektId = 1, .Selekt = "Partner", .SelektIndex = 1}))
     End Sub
 
     <Fact>
@@ -233,6 +237,11 @@ Public Class AddressListTests
         Assert.Equal(2, oListe.Count)
         Assert.Equal("SCH1", oListe(1).AdrNrGes)
         Assert.True(oListe.Find("Büro", "info@mueller.de", ""))
+        Assert.Equal(1, oListe.Count)
+        ' The number stands beside the contact text as its alternative, never beside the name.
+        Assert.True(oListe.Find("Büro", "", "022112345"))
+        Assert.Equal(0, oListe.Count)
+        Assert.True(oListe.Find("", "0221-12345", "022112345"))
         Assert.Equal(1, oListe.Count)
 
         Assert.True(oListe.Find("MUE1"))

@@ -395,6 +395,11 @@ Public Class AddressTests
                      String.Join("|", o.AddressNumberCombined, o.Name, o.OrtPstf(0).Ort, o.Selekt1(0).Selekt, o.Hinweis, o.Kontakte(0).Kontakt))
     End Sub
 
+    <Fact>
+    Public Sub AnAddressMadeByComHasNoMainContactYet()
+        Assert.Equal(-1, New Adresse().HauptTelefon(0).KontaktID)
+    End Sub
+
     Public Sub Dispose() Implements IDisposable.Dispose
         m_oSrv.Dispose()
         m_oDb.Dispose()

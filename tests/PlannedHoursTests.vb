@@ -32,6 +32,13 @@ Public Class PlannedHoursTests
         ' Monday from 10:00 (2 + 3.5 h), Tuesday until 14:00 (5 + 1.5 h).
         m_oRAZ.ermittleRAZ(#1/5/2026 10:00:00 AM#, #1/6/2026 2:00:00 PM#, 100, nHours, sMsg, "SILENT")
         Assert.Equal(12.0F, nHours)
+        ' One day: from 13:00 to the day-end marker, before the first slot, after the last slot.
+        m_oRAZ.ermittleRAZ(#1/5/2026 1:00:00 PM#, #1/5/2026 11:59:33 PM#, 100, nHours, sMsg, "SILENT")
+        Assert.Equal(3.0F, nHours)
+        m_oRAZ.ermittleRAZ(#1/5/2026 6:00:00 AM#, #1/5/2026 10:00:00 AM#, 100, nHours, sMsg, "SILENT")
+        Assert.Equal(3.0F, nHours)
+        m_oRAZ.ermittleRAZ(#1/5/2026 5:00:00 PM#, #1/5/2026 6:00:00 PM#, 100, nHours, sMsg, "SILENT")
+        Assert.Equal(0F, nHours)
     End Sub
 
     <Fact>

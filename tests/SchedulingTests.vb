@@ -258,6 +258,9 @@ Public Class SchedulingTests
         Assert.True(m_oTermine.SaveSerie(oA))
         Assert.Equal("R", oGespeichert().Typ)
         Assert.Equal(#1/9/2030 8:00#, oGespeichert().TerminVon)
+
+        IO.File.WriteAllText(m_oDb.AppPath & "bnContrl.ini", "[Datenbanken]" & vbLf & "AlvedorTerminMonteur=" & m_oDb.AppPath & "fehlt.db" & vbLf)
+        Assert.False(m_oTermine.Save(oA))
     End Sub
 
     <Fact>
