@@ -709,7 +709,7 @@ Imports ALVEDOR.Common
 	''' <param name="sBIC"></param>
     ''' <param name="sBank">!! Diesen Parameter niemals verändern!</param>
 	''' <param name="nSearchType"></param>
-	''' <returns>BankId Bei Erfolg, 0 bei nicht gefunden,-1 bei Fehler</returns>
+	''' <returns>BankId bei Erfolg, -1 bei nicht gefunden oder Fehler</returns>
 	''' <remarks></remarks>
 	Public Function Exists(ByVal sBIC As String, ByVal sBank As String, ByVal nSearchType As enuSearchType) As Integer
 		Dim nLoop, nRetval As Integer
