@@ -427,8 +427,8 @@ Weiter:     ' Finalen Code ausführen
         Dim bis As Date
         Dim DAte1 As DateTime
         Dim woTag As DayOfWeek
-        Dim jahr As String
-        Dim monat As String
+        Dim sBisUhrzeit As String
+        Dim sVonUhrzeit As String
         Dim siDiffNeu As Single = 0
 
         Dim sRSvon1 As String = ""
@@ -437,7 +437,6 @@ Weiter:     ' Finalen Code ausführen
         Dim sRSbis1 As String = ""
         Dim sRSbis2 As String = ""
         Dim sRSbis3 As String = ""
-        Dim tag As String = ""
         Dim blnZahlungZumNaechstenTag As Boolean = False
         Dim datErsterTag As Date
         Dim blnPrivateFlagZweiGleiche As Boolean = False
@@ -489,11 +488,10 @@ Weiter:     ' Finalen Code ausführen
         Catch ex As Exception
             woTag = Today.DayOfWeek
         End Try
-        ' The second argument fills the slot 1 start, so from here on tag holds that start time.
-        StartEndeZeitFeststellen(woTag, tag, sRSvon2, sRSvon3, sRSbis1, sRSbis2, sRSbis3)
+        StartEndeZeitFeststellen(woTag, sRSvon1, sRSvon2, sRSvon3, sRSbis1, sRSbis2, sRSbis3)
         ' Pauses are taken from the unclamped vonZeit and bisZeit, before von and bis are moved
         ' onto the schedule below.
-        PauseZeitenFeststellen(PauseMinuten, vonZeit, bisZeit, tag, sRSvon2, sRSvon3, sRSbis1, sRSbis2, sRSbis3)
+        PauseZeitenFeststellen(PauseMinuten, vonZeit, bisZeit, sRSvon1, sRSvon2, sRSvon3, sRSbis1, sRSbis2, sRSbis3)
 
         objFrom = vonZeit.TimeOfDay()
         objTo = bisZeit.TimeOfDay
@@ -507,10 +505,10 @@ Weiter:     ' Finalen Code ausführen
             objTo = datErsterTag.TimeOfDay
         End If
 
-        ' A start at midnight is moved to the day's first scheduled start held in tag. The
+        ' A start at midnight is moved to the day's first scheduled start held in sRSvon1. The
         ' midnight Date converts to text without a time, so the slot time is appended.
         If objFrom.Hours = 0 And objFrom.Minutes = 0 Then
-            von = von & " " & tag
+            von = von & " " & sRSvon1
         End If
 
 
@@ -568,70 +566,70 @@ Weiter:     ' Finalen Code ausführen
 
         ' The end time is tested here. If it lies before some scheduled start, the start is first
         ' taken as given, truncated to whole minutes. Start and end are then clamped below.
-        checkeVonzeitKleinerVonRAZ(objTo, tag, sRSvon2, sRSvon3, istAllerKleinerVon)
+        checkeVonzeitKleinerVonRAZ(objTo, sRSvon1, sRSvon2, sRSvon3, istAllerKleinerVon)
         If istAllerKleinerVon = True Then
             von = vonZeit.Date & " " & Format(objFrom.Hours, "00") & ":" & Format(objFrom.Minutes, "00")
         End If
-                monat = ""
-                jahr = ""
+        sVonUhrzeit = ""
+        sBisUhrzeit = ""
 
-                ' monat holds vonZeit's time and jahr holds bisZeit's time, both as "HH:mm" so
-                ' they compare as text with the slot strings.
-                monat = Format(DatePart(DateInterval.Hour, vonZeit), "00") & ":" & Format(DatePart(DateInterval.Minute, vonZeit), "00")
-                jahr = Format(DatePart(DateInterval.Hour, bisZeit), "00") & ":" & Format(DatePart(DateInterval.Minute, bisZeit), "00")
-                If blnRAZ24Uhr = True Then
-                    bis = vonZeit.Date() & " 23:59:00 PM"  ' diese Zuweisung ist gültig, wenn im RAZ für Mo-So '00:00' hinterlegt ist
+        ' sVonUhrzeit and sBisUhrzeit hold vonZeit's and bisZeit's time as "HH:mm", so
+        ' they compare as text with the slot strings.
+        sVonUhrzeit = Format(DatePart(DateInterval.Hour, vonZeit), "00") & ":" & Format(DatePart(DateInterval.Minute, vonZeit), "00")
+        sBisUhrzeit = Format(DatePart(DateInterval.Hour, bisZeit), "00") & ":" & Format(DatePart(DateInterval.Minute, bisZeit), "00")
+        If blnRAZ24Uhr = True Then
+            bis = vonZeit.Date() & " 23:59:00 PM"  ' diese Zuweisung ist gültig, wenn im RAZ für Mo-So '00:00' hinterlegt ist
+        Else
+            ' bis is clamped to the earlier of sBisUhrzeit and each used end slot. The later
+            ' slots overwrite the earlier ones. Example: sBisUhrzeit "23:59" and bis2 "16:00"
+            ' give 16:00.
+            If sRSbis1 <> "" And sRSbis1 <> "00:00" Then
+                If sBisUhrzeit > sRSbis1 Then
+                    bis = vonZeit.Date() & " " & sRSbis1
                 Else
-                    ' bis is clamped to the earlier of jahr and each used end slot. The later
-                    ' slots overwrite the earlier ones. Example: jahr "23:59" and bis2 "16:00"
-                    ' give 16:00.
-                    If sRSbis1 <> "" And sRSbis1 <> "00:00" Then
-                        If jahr > sRSbis1 Then
-                            bis = vonZeit.Date() & " " & sRSbis1
-                        Else
-                            bis = vonZeit.Date() & " " & jahr
-                        End If
-                    End If
-                    If sRSbis2 <> "" And sRSbis2 <> "00:00" Then
-                        If jahr > sRSbis2 Then
-                            bis = vonZeit.Date() & " " & sRSbis2
-                        Else
-                            bis = vonZeit.Date() & " " & jahr
-                        End If
-                    End If
-                    If sRSbis3 <> "" And sRSbis3 <> "00:00" Then
-                        If jahr > sRSbis3 Then
-                            bis = vonZeit.Date() & " " & sRSbis3
-                        Else
-                            bis = vonZeit.Date() & " " & jahr
-                        End If
-                    End If
+                    bis = vonZeit.Date() & " " & sBisUhrzeit
                 End If
+            End If
+            If sRSbis2 <> "" And sRSbis2 <> "00:00" Then
+                If sBisUhrzeit > sRSbis2 Then
+                    bis = vonZeit.Date() & " " & sRSbis2
+                Else
+                    bis = vonZeit.Date() & " " & sBisUhrzeit
+                End If
+            End If
+            If sRSbis3 <> "" And sRSbis3 <> "00:00" Then
+                If sBisUhrzeit > sRSbis3 Then
+                    bis = vonZeit.Date() & " " & sRSbis3
+                Else
+                    bis = vonZeit.Date() & " " & sBisUhrzeit
+                End If
+            End If
+        End If
 
-                ' von is clamped to the later of monat and each used start slot. tag, the first
-                ' slot, is checked last and so decides. Example: monat "06:30" and tag "07:00"
-                ' give 07:00, while "09:15" stays 09:15.
-                If sRSvon3 <> "" And sRSvon3 <> "00:00" Then
-                    If monat < sRSvon3 Then
-                        von = vonZeit.Date() & " " & sRSvon3
-                    Else
-                        von = vonZeit.Date() & " " & monat
-                    End If
-                End If
-                If sRSvon2 <> "" And sRSvon2 <> "00:00" Then
-                    If monat < sRSvon2 Then
-                        von = vonZeit.Date() & " " & sRSvon2
-                    Else
-                        von = vonZeit.Date() & " " & monat
-                    End If
-                End If
-                If tag <> "" And tag <> "00:00" Then
-                    If monat < tag Then
-                        von = vonZeit.Date() & " " & tag
-                    Else
-                        von = vonZeit.Date() & " " & monat
-                    End If
-                End If
+        ' von is clamped to the later of sVonUhrzeit and each used start slot. sRSvon1, the first
+        ' slot, is checked last and so decides. Example: sVonUhrzeit "06:30" and sRSvon1 "07:00"
+        ' give 07:00, while "09:15" stays 09:15.
+        If sRSvon3 <> "" And sRSvon3 <> "00:00" Then
+            If sVonUhrzeit < sRSvon3 Then
+                von = vonZeit.Date() & " " & sRSvon3
+            Else
+                von = vonZeit.Date() & " " & sVonUhrzeit
+            End If
+        End If
+        If sRSvon2 <> "" And sRSvon2 <> "00:00" Then
+            If sVonUhrzeit < sRSvon2 Then
+                von = vonZeit.Date() & " " & sRSvon2
+            Else
+                von = vonZeit.Date() & " " & sVonUhrzeit
+            End If
+        End If
+        If sRSvon1 <> "" And sRSvon1 <> "00:00" Then
+            If sVonUhrzeit < sRSvon1 Then
+                von = vonZeit.Date() & " " & sRSvon1
+            Else
+                von = vonZeit.Date() & " " & sVonUhrzeit
+            End If
+        End If
 
 
 DiffBerechnen:
