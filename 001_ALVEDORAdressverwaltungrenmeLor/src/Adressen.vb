@@ -184,7 +184,7 @@ Partial Public Class Adressen
     ''' database step has succeeded.
     ''' </summary>
     Public Function Add(ByVal oNewAdresse As Adresse, ByVal nRange As enuAddressSave, ByVal bTextRech As Boolean) As Boolean
-        Dim bOpeningDatabase As Boolean
+        Dim bDbOpen As Boolean
 
         ' There is no Catch, so exceptions reach the caller after the Finally block has run.
         ' BriefAnrede is rebuilt from the raw text before anything is stored, and Briefanrede
@@ -206,7 +206,7 @@ Partial Public Class Adressen
             Else
                 ' True means the connection was already open on entry, so the Finally block
                 ' leaves it open for the caller.
-                bOpeningDatabase = True
+                bDbOpen = True
             End If
 
             'Neue AdresseNr N ermitteln
@@ -239,7 +239,7 @@ Partial Public Class Adressen
 
             ' The next-number result is released only when this method opened the connection
             ' itself.
-            If Not bOpeningDatabase Then _addressService.SQL.rsNewAdrNrN = Nothing
+            If Not bDbOpen Then _addressService.SQL.rsNewAdrNrN = Nothing
 
             ' Two query and insert pairs run in this order, InsertAdresseNew first and then
             ' InsertAdresse, each after its own QueryAdresse with AddressInsertUpdate.
@@ -284,7 +284,7 @@ Partial Public Class Adressen
         Finally
             ' This runs on every Return and on exceptions. It closes and clears the connection
             ' only when this method opened it.
-            If Not bOpeningDatabase Then
+            If Not bDbOpen Then
                 With _addressService.SQL
                     .rsAdresse = Nothing
 
@@ -302,13 +302,13 @@ Partial Public Class Adressen
     ''' off.
     ''' </summary>
     Private Function AddAllgemeineAdressfelder(oNewAdresse As Adresse) As Boolean
-        Dim bOpeningDatabase As Boolean
+        Dim bDbOpen As Boolean
         Dim bReopenAdress As Boolean
 
         If Not _addressService.AllgemeineAdressFelderVerwenden Then Return True
 
         Try
-            ' In this branch bOpeningDatabase stays False, so the Finally block always closes
+            ' In this branch bDbOpen stays False, so the Finally block always closes
             ' and clears dbAdressen; a connection the caller had open is opened again.
             If _addressService.oFilePath.GetDBPfad(DBArten.dbAdr) <> _addressService.oFilePath.GetDBPfad(DBArten.dbGrund) Then
                 If Not _addressService.SQL.dbAdressen Is Nothing Then
@@ -327,7 +327,7 @@ Partial Public Class Adressen
                         Return False
                     End If
                 Else
-                    bOpeningDatabase = True
+                    bDbOpen = True
                 End If
             End If
 
@@ -349,7 +349,7 @@ Partial Public Class Adressen
 
             Return True
         Finally
-            If Not bOpeningDatabase Then
+            If Not bDbOpen Then
                 With _addressService.SQL
                     .rsAdresse = Nothing
 
@@ -369,7 +369,7 @@ Partial Public Class Adressen
     ''' that record.
     ''' </summary>
     Public Function Update(ByVal oNewAdresse As Adresse, ByVal nRange As enuAddressSave, ByVal bTextRech As Boolean) As Boolean
-        Dim bOpeningDatabase As Boolean
+        Dim bDbOpen As Boolean
         Dim i As Integer
 
         Try
@@ -387,7 +387,7 @@ Partial Public Class Adressen
                     Return False
                 End If
             Else
-                bOpeningDatabase = True
+                bDbOpen = True
             End If
 
             'Adresse von oNewAdresse:
@@ -435,7 +435,7 @@ Partial Public Class Adressen
             End If
             Return True
         Finally
-            If Not bOpeningDatabase Then
+            If Not bDbOpen Then
                 With _addressService.SQL
                     .rsAdresse = Nothing
 
@@ -448,7 +448,7 @@ Partial Public Class Adressen
         End Try
     End Function
     Public Function UpdateAllgemeineAdressfelder(oNewAdresse As Adresse) As Boolean
-        Dim bOpeningDatabase As Boolean
+        Dim bDbOpen As Boolean
         Dim bReopenAdress As Boolean
 
         If Not _addressService.AllgemeineAdressFelderVerwenden Then Return True
@@ -471,7 +471,7 @@ Partial Public Class Adressen
                         Return False
                     End If
                 Else
-                    bOpeningDatabase = True
+                    bDbOpen = True
                 End If
             End If
 
@@ -485,7 +485,7 @@ Partial Public Class Adressen
 
             Return True
         Finally
-            If Not bOpeningDatabase Then
+            If Not bDbOpen Then
                 With _addressService.SQL
                     .rsAdresse = Nothing
 
@@ -505,7 +505,7 @@ Partial Public Class Adressen
     ''' entry changes only if that succeeds.
     ''' </summary>
     Public Function UpdateLetzterZugriff(ByVal nIndex As Integer, ByVal sUser As String, ByVal dtDate As Date) As Boolean
-        Dim bOpeningDatabase As Boolean
+        Dim bDbOpen As Boolean
 
         Try
             ' Datenbank ist geöffnet?
@@ -518,7 +518,7 @@ Partial Public Class Adressen
                     Return False
                 End If
             Else
-                bOpeningDatabase = True
+                bDbOpen = True
             End If
 
 
@@ -532,7 +532,7 @@ Partial Public Class Adressen
             m_Adressen(nIndex).DatumLetzterZugriff = dtDate
             Return True
         Finally
-            If Not bOpeningDatabase Then
+            If Not bDbOpen Then
                 With _addressService.SQL
                     If Not .dbAdressen Is Nothing Then
                         .dbAdressen.CloseDatabase()
@@ -543,7 +543,7 @@ Partial Public Class Adressen
         End Try
     End Function
     Public Function UpdateLetzteAenderung(ByVal nIndex As Integer, ByVal sUser As String, ByVal dtDate As Date) As Boolean
-        Dim bOpeningDatabase As Boolean
+        Dim bDbOpen As Boolean
 
         Try
             ' Datenbank ist geöffnet?
@@ -556,7 +556,7 @@ Partial Public Class Adressen
                     Return False
                 End If
             Else
-                bOpeningDatabase = True
+                bDbOpen = True
             End If
 
 
@@ -569,7 +569,7 @@ Partial Public Class Adressen
             m_Adressen(nIndex).DatumÄnderung = dtDate
             Return True
         Finally
-            If Not bOpeningDatabase Then
+            If Not bDbOpen Then
                 With _addressService.SQL
                     If Not .dbAdressen Is Nothing Then
                         .dbAdressen.CloseDatabase()
@@ -583,7 +583,7 @@ Partial Public Class Adressen
     ''' The list entry gets the new sync date only after the database update has succeeded.
     ''' </summary>
     Public Function UpdateSyncDate(ByVal nIndex As Integer, ByVal sDate As String) As Boolean
-        Dim bOpeningDatabase As Boolean
+        Dim bDbOpen As Boolean
 
         Try
             ' Datenbank ist geöffnet?
@@ -596,7 +596,7 @@ Partial Public Class Adressen
                     Return False
                 End If
             Else
-                bOpeningDatabase = True
+                bDbOpen = True
             End If
 
 
@@ -607,7 +607,7 @@ Partial Public Class Adressen
             m_Adressen(nIndex).SyncDate = sDate
             Return True
         Finally
-            If Not bOpeningDatabase Then
+            If Not bDbOpen Then
                 With _addressService.SQL
                     If Not .dbAdressen Is Nothing Then
                         .dbAdressen.CloseDatabase()

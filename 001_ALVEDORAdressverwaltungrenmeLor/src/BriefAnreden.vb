@@ -154,9 +154,9 @@ Public Class BriefAnreden
 		End If
 		
         'prüfen ob BriefAnredeId bereits belegt
-		Dim nNewBriefAnredeId As Integer = 1
-		' nNewBriefAnredeId is a pass counter, not an ID. It starts at 1, goes up once per pass
-		' and aborts with -1 at 10, so the loop runs at most nine passes.
+		Dim nDurchlauf As Integer = 1
+		' nDurchlauf starts at 1, goes up once per pass and aborts with -1 at 10, so the loop runs
+		' at most nine passes.
 		Do 
 			If oNewBriefAnrede.BriefAnredeID = -1 Then
 				'letzte Id ermitteln
@@ -189,8 +189,8 @@ Public Class BriefAnreden
 			End If
 			'Id erhöhen
 			If m_oAdrSrv.SQL.rsBriefAnrede.RecordCount > 0 Then oNewBriefAnrede.BriefAnredeID = oNewBriefAnrede.BriefAnredeID + 1
-			nNewBriefAnredeId = nNewBriefAnredeId + 1
-			If nNewBriefAnredeId = 10 Then
+			nDurchlauf = nDurchlauf + 1
+			If nDurchlauf = 10 Then
 				If Not bDbOpen Then
 					m_oAdrSrv.SQL.rsBriefAnrede = Nothing
                     m_oAdrSrv.SQL.rsNewBriefAnredeID = Nothing
