@@ -18,12 +18,12 @@ Partial Public Class clsTermine
         Dim PersNr As String
 
         Dim lngError As Short
-        Dim sword As Short ' Variable for the number of affected datasets
+        Dim lngErrorTermine As Short
 
         Dim sDBNAME As String
 
         objAuftr = New bnNETDbConn.clsConnRS
-        sword = 0
+        lngErrorTermine = 0
 
         datvon = Firstdate.ToLongTimeString
         datvon = "#" & Format(Firstdate, "MM") & "/" & Format(Firstdate, "dd") & "/" & Format(Firstdate, "yyyy") & " " & Firstdate.ToLongTimeString & "#"
@@ -105,23 +105,23 @@ Partial Public Class clsTermine
         sDBNAME = objconn.GetDBPfad(bnNETDBConnect.DBArten.dbTermine)
         objconn.Dispose()
         objconn = Nothing
-        Call objconndb.OpenDatabase(sDBNAME, sword, False, "", "")
+        Call objconndb.OpenDatabase(sDBNAME, lngErrorTermine, False, "", "")
 
         objAuftr.Database = objconndb
         Try
-            objAuftr.SQL(curSQL, "findTermineNeu", sword, 0)
+            objAuftr.SQL(curSQL, "findTermineNeu", lngErrorTermine, 0)
         Catch ex As Exception
             ErrorLog(ex, "Fehler beim laden der Termine (FindunerledigteTermine) [clsTermine]", modErrorLog.enuLogType.Full, modErrorLog.enuMessageType.MessageAndError, System.Windows.Forms.MessageBoxIcon.Exclamation, LoginInfo, AppPath, "Monteursteuerung.log")
             objconndb.Dispose()
             Exit Function
         End Try
-        If sword <> 0 Then
+        If lngErrorTermine <> 0 Then
             objconndb.Dispose()
             Exit Function
         End If
 
         count = objAuftr.RecordCount
-        sword = 0
+        lngErrorTermine = 0
 
         objAuftr = Nothing
         curSQL = Nothing
@@ -135,7 +135,7 @@ Partial Public Class clsTermine
         'Temrine anhand der vorhandenen Serien finden
         'Es wird immer nur der letzte eintrag rausgesucht
         Dim objAuftr As New bnNETDbConn.clsConnRS
-        Dim sword As Short
+        Dim lngErrorTermine As Short
 
         Dim sSQL As String
         Dim sDBNAME As String
@@ -152,10 +152,10 @@ Partial Public Class clsTermine
         objconn.Dispose()
         objconn = Nothing
         Dim i As Integer
-        Call objconndb.OpenDatabase(sDBNAME, sword, False, "", "")
+        Call objconndb.OpenDatabase(sDBNAME, lngErrorTermine, False, "", "")
         objAuftr.Database = objconndb
-        objAuftr.SQL(sSQL, "findTermine", sword, 0)
-        If sword <> 0 Then
+        objAuftr.SQL(sSQL, "findTermine", lngErrorTermine, 0)
+        If lngErrorTermine <> 0 Then
             objconndb.Dispose()
             Return False
         End If
@@ -187,7 +187,7 @@ Partial Public Class clsTermine
     Public Function FindDate(ByVal Von As String, ByVal Bis As String) As Boolean
 
         Dim objAuftr As New bnNETDbConn.clsConnRS
-        Dim sword As Short
+        Dim lngErrorTermine As Short
 
         Dim sSQL As String
         Dim sDBNAME As String
@@ -204,11 +204,11 @@ Partial Public Class clsTermine
         sDBNAME = objconn.GetDBPfad(bnNETDBConnect.DBArten.dbTermine)
         objconn.Dispose()
         objconn = Nothing
-        Call objconndb.OpenDatabase(sDBNAME, sword, False, "", "")
+        Call objconndb.OpenDatabase(sDBNAME, lngErrorTermine, False, "", "")
 
         objAuftr.Database = objconndb
-        objAuftr.SQL(sSQL, "findTermine", sword, 0)
-        If sword <> 0 Then
+        objAuftr.SQL(sSQL, "findTermine", lngErrorTermine, 0)
+        If lngErrorTermine <> 0 Then
             objconndb.Dispose()
             Exit Function
         End If

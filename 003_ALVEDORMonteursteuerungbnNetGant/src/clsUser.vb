@@ -70,9 +70,9 @@ Option Explicit On
 
                     Connection.Init(AppPath, LoginInfo, BenutztEigeneGrdDaten)
 
-                    Dim Laenge As Short
+                    Dim lngError As Short
                     Try
-                        db.OpenDatabase(Connection.GetDBPfad(ALVEDOR.Basics.bnNETDBConnect.DBArten.dbtAuftrag), Laenge, False, "", "")
+                        db.OpenDatabase(Connection.GetDBPfad(ALVEDOR.Basics.bnNETDBConnect.DBArten.dbtAuftrag), lngError, False, "", "")
                         Connection.Dispose()
                         Connection = Nothing
                     Catch exp As Exception
@@ -82,9 +82,9 @@ Option Explicit On
                         Return ""
                     End Try
 
-                    ' OpenDatabase reports failure through Laenge. Any nonzero value shows a
+                    ' OpenDatabase reports failure through lngError. Any nonzero value shows a
                     ' message and returns an empty name.
-                    If Laenge <> 0 Then
+                    If lngError <> 0 Then
                         MsgBox("Datenbank öffnen - - Fehler")
                         db.Dispose()
                         Return ""
@@ -95,7 +95,7 @@ Option Explicit On
 
                     Try
                         ' PersNr has passed IsNumeric here, so it is appended without quotes.
-                        rs.SQL("SELECT Personal.name FROM Personal where PersonalNr = " & PersNr & "", "Getper", Laenge, 0)
+                        rs.SQL("SELECT Personal.name FROM Personal where PersonalNr = " & PersNr & "", "Getper", lngError, 0)
                     Catch exp As Exception
 
                         ErrorLog(exp, "Fehler beim abstellen des SQL Befehls (PersName) [frmGanttTermine]", enuLogType.Full, enuMessageType.MessageAndError, MessageBoxIcon.Exclamation, LoginInfo, AppPath, "Monteursteuerung.log")
@@ -103,7 +103,7 @@ Option Explicit On
                         Return ""
                     End Try
 
-                    If Laenge <> 0 Then
+                    If lngError <> 0 Then
                         MsgBox("Daten abfragen - - Fehler")
                         db.Dispose()
                         Return ""
@@ -128,7 +128,7 @@ Option Explicit On
                     Dim rsSQL As New ALVEDOR.Basics.bnNETDbConn.clsConnRS
                     Dim ConnectionSQL As New ALVEDOR.Basics.bnNETDBConnect.DBConnect
                     Dim strDBSQL As String
-                    Dim LenSQL As Short
+                    Dim lngErrorSQL As Short
 
                     ConnectionSQL.Init(AppPath, LoginInfo, BenutztEigeneGrdDaten)
                     Try
@@ -138,7 +138,7 @@ Option Explicit On
 
                         ' User names live in the second SQL database (dbtSQL2), not in the order
                         ' database.
-                        dbSQL.OpenDatabase(ConnectionSQL.GetDBPfad(ALVEDOR.Basics.bnNETDBConnect.DBArten.dbtSQL2), LenSQL, False, "", "")
+                        dbSQL.OpenDatabase(ConnectionSQL.GetDBPfad(ALVEDOR.Basics.bnNETDBConnect.DBArten.dbtSQL2), lngErrorSQL, False, "", "")
                         ConnectionSQL.Dispose()
                         ConnectionSQL = Nothing
                     Catch exp As Exception
@@ -148,7 +148,7 @@ Option Explicit On
                         Return ""
                     End Try
 
-                    If LenSQL <> 0 Then
+                    If lngErrorSQL <> 0 Then
                         MsgBox("Datenbank öffnen - - Fehler")
                         dbSQL.Dispose()
                         Return ""
@@ -160,7 +160,7 @@ Option Explicit On
                     Try
                         ' Single quotes are doubled so that a code like O'K becomes 'O''K' inside
                         ' the literal.
-                        rsSQL.SQL("SELECT Nachname,Vorname FROM [logBenutzer] where Anmeldekuerzel = '" & Replace(PersNr, "'", "''") & "'", "Getper", LenSQL, 0)
+                        rsSQL.SQL("SELECT Nachname,Vorname FROM [logBenutzer] where Anmeldekuerzel = '" & Replace(PersNr, "'", "''") & "'", "Getper", lngErrorSQL, 0)
                     Catch exp As Exception
 
                         ErrorLog(exp, "Fehler beim abstellen des SQL Befehls (UserName) [frmGanttTermine]", enuLogType.Full, enuMessageType.MessageAndError, MessageBoxIcon.Exclamation, LoginInfo, AppPath, "Monteursteuerung.log")
@@ -168,7 +168,7 @@ Option Explicit On
                         Return ""
                     End Try
 
-                    If LenSQL <> 0 Then
+                    If lngErrorSQL <> 0 Then
                         MsgBox("Daten abfragen - - Fehler")
                         dbSQL.Dispose()
                         Return ""
