@@ -53,7 +53,7 @@ Partial Friend Class clsSQL
             dbAdressen.Begintrans()
 
             With oNewAdressVerteiler
-                sVerteiler = "" & .Verteiler(0).Verteiler
+                sVerteiler = .Verteiler(0).Verteiler
                 ' Only the first entry of Verteiler is written and any further entries are
                 ' ignored. An empty list throws here, which rolls the transaction back and returns
                 ' False.

@@ -96,7 +96,6 @@ Friend Class clsConnectorBasis
         ' matching property setter stored.
         For Each piProp In Props
             For i = i2 To k + i2 - 1
-                Dim i3 As Integer = i \ k
                 If piProp.CanRead And Props_2(i Mod k).CanRead And Props_2(i Mod k).CanWrite Then
                     If piProp.Name = Props_2(i Mod k).Name Then
                         ' Each input property is matched by name only. Values are passed as they
@@ -116,7 +115,6 @@ Friend Class clsConnectorBasis
         i2 = 0
         For Each fiFiel In fields
             For i = i2 To k + i2 - 1
-                Dim i3 As Integer = i \ k
                 If fiFiel.Name = fields_2(i Mod k).Name Then
                     fields_2(i Mod k).SetValue(oOutput, fiFiel.GetValue(oInput))
                     Exit For
@@ -166,7 +164,6 @@ Friend Class clsConnectorBasis
         i2 = 0
         For Each piProp In Props
             For i = i2 To k + i2 - 1
-                Dim i3 As Integer = i \ k
                 If piProp.CanRead And Props_2(i Mod k).CanRead And Props_2(i Mod k).CanWrite Then
                     If piProp.Name = Props_2(i Mod k).Name Then
                         Props_2(i Mod k).SetValue(oOutput, piProp.GetValue(oInput, Nothing), Nothing)
@@ -184,7 +181,6 @@ Friend Class clsConnectorBasis
         i2 = 0
         For Each fiFiel In fields
             For i = i2 To k + i2 - 1
-                Dim i3 As Integer = i \ k
                 If fiFiel.Name = fields_2(i Mod k).Name Then
                     fields_2(i Mod k).SetValue(oOutput, fiFiel.GetValue(oInput), Nothing)
                     i2 = i + 1
