@@ -158,15 +158,15 @@ Public Class frmTerminverschieben
         End If
 
         Dim StartDate As Date
-        Dim EndDate As Date
+        Dim StartTime As Date
         Dim newDate As Date
 
         Try
             'Zuerst muss überprüft werden, ob das Termin-Datum gesetzt ist, ist dies nicht gesetzt, so wird auf jeden Fall das 
             'Anfangsdatum gesetzt, da es keinen Sinn macht, eine Uhrzeit zu haben und kein Datum!
             StartDate = CDate(jsccStartDate.Value).Date
-            EndDate = CDate(jsccStartTime.Value)
-            newDate = StartDate.Add(EndDate.TimeOfDay)
+            StartTime = CDate(jsccStartTime.Value)
+            newDate = StartDate.Add(StartTime.TimeOfDay)
             Me.jsccStartDate.Value = newDate
         Catch ex As Exception
         End Try
