@@ -722,8 +722,8 @@ DiffBerechnen:
                                        ByVal sRSbis1 As String, _
                                        ByVal sRSbis2 As String, _
                                        ByVal sRSbis3 As String)
-        Dim von As DateTime
-        Dim bis As DateTime
+        Dim dtPauseBeginn As DateTime
+        Dim dtPauseEnde As DateTime
         Dim pau1 As Single = 0
         Dim pau2 As Single = 0
         Dim pau3 As Single = 0
@@ -759,38 +759,38 @@ DiffBerechnen:
 
         ' erst mal die möglichen Pausen festhalten
         If sRSvon2 <> "00:00" And sRSbis1 <> "00:00" Then
-            bis = sRSbis1
-            von = sRSvon2
-            pau2 = DateDiff(DateInterval.Minute, bis, von)
+            dtPauseBeginn = sRSbis1
+            dtPauseEnde = sRSvon2
+            pau2 = DateDiff(DateInterval.Minute, dtPauseBeginn, dtPauseEnde)
         End If
 
         If sRSvon3 <> "00:00" And sRSbis2 <> "00:00" Then
-            Dim b4Blind As Boolean
-            Dim bBl_Jahr As Boolean
-            b4Blind = False
-            bBl_Jahr = False
+            Dim bBis2War24 As Boolean
+            Dim bBis3War24 As Boolean
+            bBis2War24 = False
+            bBis3War24 = False
             ' "24:00" is kept as text for the string comparisons further down, but it cannot be
             ' converted to a DateTime. It is swapped for "23:59" only while pau3 is computed, and
             ' the sign of pau3 is then dropped. The parameters are ByVal, so these rewrites never
             ' reach the caller's slot strings.
             If sRSbis3 = "24:00" Then
-                bBl_Jahr = True
-                sRSbis3 = "23:59" ' dieses und das bBl_Jahr ist zwingend notwendig, da ansonsten die zurückgegebene Anzahl Minuten falsch sein koennte.
+                bBis3War24 = True
+                sRSbis3 = "23:59" ' dieses und das bBis3War24 ist zwingend notwendig, da ansonsten die zurückgegebene Anzahl Minuten falsch sein koennte.
             End If
             If sRSbis2 = "24:00" Then
-                b4Blind = True
-                sRSbis2 = "23:59" ' dieses und das bBl_Jahr ist zwingend notwendig, da ansonsten die zurückgegebene Anzahl Minuten falsch sein koennte.
+                bBis2War24 = True
+                sRSbis2 = "23:59" ' dieses und das bBis2War24 ist zwingend notwendig, da ansonsten die zurückgegebene Anzahl Minuten falsch sein koennte.
             End If
-            bis = sRSvon3
-            von = sRSbis2
-            pau3 = DateDiff(DateInterval.Minute, von, bis)
-            If bBl_Jahr = True Then
+            dtPauseEnde = sRSvon3
+            dtPauseBeginn = sRSbis2
+            pau3 = DateDiff(DateInterval.Minute, dtPauseBeginn, dtPauseEnde)
+            If bBis3War24 = True Then
                 If pau3 < 0 Then
                     pau3 = pau3 * -1
                 End If
                 sRSbis3 = "24:00" ' lediglich diese Rückstellung dient der weiteren Verwendung der Variablen
             End If
-            If b4Blind = True Then
+            If bBis2War24 = True Then
                 If pau3 < 0 Then
                     pau3 = pau3 * -1
                 End If
