@@ -32,14 +32,14 @@ Partial Public Class Adressen
             oGrdSrv.init(clsBnNETInit.AppPath, clsBnNETInit.LoginInfo, clsBnNETInit.EigeneGrundDaten, "")
 
             sFunction = "Grunddaten für VIS auslesen"
-            Dim sVIS As String = oGrdSrv.Lesen("FIBU0004", enumFeldtyp.Kurztext)
-            If sVIS.ToUpper = "VIS" Then
+            Dim sFibu As String = oGrdSrv.Lesen("FIBU0004", enumFeldtyp.Kurztext)
+            If sFibu.ToUpper = "VIS" Then
                 'Ist VIS-Version
                 _currentIndex = 1
-            ElseIf sVIS.ToUpper = "SYSKAOFCK" Then
+            ElseIf sFibu.ToUpper = "SYSKAOFCK" Then
                 'Ist SYSKA-Version
                 _currentIndex = 2
-            ElseIf sVIS.ToUpper = "SYSKAEURO" Then
+            ElseIf sFibu.ToUpper = "SYSKAEURO" Then
                 'Ist SYSKAEuro-Version
                 _currentIndex = 3
             Else
@@ -175,7 +175,7 @@ Partial Public Class Adressen
             sFunction = "Neue Adresse an FiBu übertragen"
             ' Only VIS (1), SYSKA (2) and SYSKAEuro (3) are set above; other settings skip the transfer.
             If _currentIndex > 0 Then
-                If Not Address2VIS(oNewAddress, 1, _addressService.oFilePath.GetDBPfad(DBArten.IZ)) Then Return False
+                If Not Address2Fibu(oNewAddress, 1, _addressService.oFilePath.GetDBPfad(DBArten.IZ)) Then Return False
             End If
 
             Return True
@@ -193,7 +193,7 @@ Partial Public Class Adressen
     ''' Sends one address to the accounting system chosen by _currentIndex. It returns False if the
     ''' gateway call fails or throws.
     ''' </summary>
-    Friend Function Address2VIS(ByVal oNewAddress As Adresse, ByVal nType As Integer, ByVal sAdrDBPath As String) As Boolean
+    Friend Function Address2Fibu(ByVal oNewAddress As Adresse, ByVal nType As Integer, ByVal sAdrDBPath As String) As Boolean
 
         'Überträgt eine Adresse an die Finanzbuchhaltung
 
@@ -283,14 +283,14 @@ Partial Public Class Adressen
             oGrdSrv.init(clsBnNETInit.AppPath, clsBnNETInit.LoginInfo, clsBnNETInit.EigeneGrundDaten, "")
 
             sFunction = "Grunddaten für VIS auslesen"
-            Dim sVIS As String = oGrdSrv.Lesen("FIBU0004", enumFeldtyp.Kurztext)
-            If sVIS.ToUpper = "VIS" Then
+            Dim sFibu As String = oGrdSrv.Lesen("FIBU0004", enumFeldtyp.Kurztext)
+            If sFibu.ToUpper = "VIS" Then
                 'Ist VIS-Version
                 _currentIndex = 1
-            ElseIf sVIS.ToUpper = "SYSKAOFCK" Then
+            ElseIf sFibu.ToUpper = "SYSKAOFCK" Then
                 'Ist SYSKA-Version
                 _currentIndex = 2
-            ElseIf sVIS.ToUpper = "SYSKAEURO" Then
+            ElseIf sFibu.ToUpper = "SYSKAEURO" Then
                 'Ist SYSKAEuro-Version
                 _currentIndex = 3
             Else
@@ -410,7 +410,7 @@ Partial Public Class Adressen
             If _currentIndex > 0 Then
                 ' Type 0 sends the change to accounting. If that fails, the method returns False
                 ' even though the local update has already been saved.
-                If Not Address2VIS(oNewAddress, 0, _addressService.oFilePath.GetDBPfad(DBArten.IZ)) Then Return False
+                If Not Address2Fibu(oNewAddress, 0, _addressService.oFilePath.GetDBPfad(DBArten.IZ)) Then Return False
             End If
 
             Return True

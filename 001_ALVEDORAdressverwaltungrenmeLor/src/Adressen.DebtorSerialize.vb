@@ -53,7 +53,7 @@ Partial Public Class Adressen
                 sControl = .Lesen("FIBU0004", Nothing)
 
                 ' Comparison ignores case because of ToUpper. Only a value above zero leads to
-                ' Address2VIS further down.
+                ' Address2Fibu further down.
                 Select Case sControl.ToUpper
                     Case "VIS"
                         Me._currentIndex = 1
@@ -188,9 +188,9 @@ Partial Public Class Adressen
                     Call Me.TextRecherche(oAdresse)
 
                     ' At this point the new number is already stored in the database. A False from
-                    ' Address2VIS does not undo it.
+                    ' Address2Fibu does not undo it.
                     If Me._currentIndex > 0 Then
-                        If Not Me.Address2VIS(oAdresse, 0, Me._addressService.oFilePath.GetDBPfad(DBArten.Adressen)) Then
+                        If Not Me.Address2Fibu(oAdresse, 0, Me._addressService.oFilePath.GetDBPfad(DBArten.Adressen)) Then
                             If Not bRdSetOPen Then
                                 rsDebitKreditNr = Nothing
                                 rsDebitKreditNrMax = Nothing

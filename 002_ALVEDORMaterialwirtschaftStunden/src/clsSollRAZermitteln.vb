@@ -438,7 +438,7 @@ Weiter:     ' Finalen Code ausführen
         Dim sRSbis2 As String = ""
         Dim sRSbis3 As String = ""
         Dim blnZahlungZumNaechstenTag As Boolean = False
-        Dim datErsterTag As Date
+        Dim dtTagesende As Date
         Dim blnPrivateFlagZweiGleiche As Boolean = False
         Dim PauseMinuten As Single = 0
         Dim sBeginnUhrzeit As String = ""
@@ -501,8 +501,8 @@ Weiter:     ' Finalen Code ausführen
         ' rounding.
         If objTo.Hours = 0 And objTo.Minutes = 0 And objTo.Seconds = 0 Then
             blnRAZ24Uhr = True
-            datErsterTag = vonZeit.Date() & " 23:59:33 PM"
-            objTo = datErsterTag.TimeOfDay
+            dtTagesende = vonZeit.Date() & " 23:59:33 PM"
+            objTo = dtTagesende.TimeOfDay
         End If
 
         ' A start at midnight is moved to the day's first scheduled start held in sRSvon1. The
@@ -1166,7 +1166,7 @@ DiffBerechnen:
     ''' connection again. The path comes from DBConnect for the Personal database, not from m_oInit.
     ''' </summary>
     Private Sub db_personal_oeffnen(ByVal sParm As String)
-        Dim vsSort As Int16
+        Dim nError As Int16
 
         ' "SILENT" is matched regardless of case.
         Dim sParmUpper As String = sParm.ToUpper
@@ -1188,7 +1188,7 @@ DiffBerechnen:
 
         Try
             ' A failed open is logged, and execution continues with the unopened connection.
-            db_pers.OpenDatabase(sPers, vsSort, True, "", "")
+            db_pers.OpenDatabase(sPers, nError, True, "", "")
         Catch ex As Exception
             If sParmUpper = "SILENT" Then
                 ' Silent mode covers only this one log call and is then switched off again.

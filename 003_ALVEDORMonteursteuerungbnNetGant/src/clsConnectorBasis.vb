@@ -233,7 +233,7 @@ Friend Class clsConnectorBasis
         Dim connrs As bnNETDbConn.clsConnRS = Nothing
         Dim sSQL As String
         Dim i2 As Short
-        Dim sPathMonteursteuerungDB As String = ""
+        Dim sPathGrunddatenDB As String = ""
 
         sPath = dbPathProgramme.FilePath(bnAXNETDbPath.enuFileName.Grunddaten_DB)
 
@@ -244,9 +244,9 @@ Friend Class clsConnectorBasis
 
             conndb = New bnNETDbConn.clsConnDB
             connrs = New bnNETDbConn.clsConnRS
-            sPathMonteursteuerungDB = clsConnectorBasis.dbPathProgramme().FilePath(bnAXNETDbPath.enuFileName.Grunddaten_DB)
+            sPathGrunddatenDB = clsConnectorBasis.dbPathProgramme().FilePath(bnAXNETDbPath.enuFileName.Grunddaten_DB)
             Try
-                conndb.OpenDatabase(sPathMonteursteuerungDB, i2, False)
+                conndb.OpenDatabase(sPathGrunddatenDB, i2, False)
             Catch ex As Exception
                 Throw
             End Try

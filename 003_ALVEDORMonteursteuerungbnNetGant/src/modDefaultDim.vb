@@ -4,7 +4,7 @@ Module modDefaultDim
     Private m_sBenutzerID As String
     Private m_sProjektArt As String
     Private m_bDemoVersion As Boolean
-    Private m_bAppPath As String
+    Private m_sAppPath As String
 
     Friend Property BenutztEigeneGrdDaten() As Boolean
         Get
@@ -80,10 +80,10 @@ Module modDefaultDim
 
     Friend Property AppPath() As String
         Get
-            AppPath = m_bAppPath
+            AppPath = m_sAppPath
         End Get
         Set(ByVal Value As String)
-            m_bAppPath = Value
+            m_sAppPath = Value
         End Set
     End Property
 
