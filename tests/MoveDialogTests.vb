@@ -29,9 +29,9 @@ Public Class MoveDialogTests
 
     ''' <summary>
     ''' The host's call with the proposed times 03/03 09:00-13:00; aktion works the shown dialog like a
-    ''' person. Returns the appointment the call hands back.
+    ''' person. The call returns whether the move was saved; this returns the appointment it hands back.
     ''' </summary>
-    Private Function Verschieben(ByVal aktion As Action(Of Form)) As clsTermin
+    Private Function Verschieben(ByVal aktion As Action(Of Form), Optional ByVal bGespeichert As Boolean = True) As clsTermin
         Dim oTermin As New clsTermin With {.TerminID = m_nTerminID, .Adresse = "SUB1", .TypNr = "A-4711", .Beschreibung = "Kessel",
             .TerminVon = #3/3/2026 9:00:00 AM#, .TerminBis = #3/3/2026 1:00:00 PM#}
         Dim oFehler As Exception = Nothing
@@ -48,7 +48,7 @@ Public Class MoveDialogTests
                                     End Try
                                 End Sub
         oTimer.Start()
-        Assert.True(m_oTermine.TerminVerschiebenMobMonteur(oTermin))
+        Assert.Equal(bGespeichert, m_oTermine.TerminVerschiebenMobMonteur(oTermin))
         oTimer.Dispose()
         If oFehler IsNot Nothing Then Throw New Exception("Fehler im Dialog", oFehler)
         Return oTermin
@@ -110,7 +110,7 @@ Public Class MoveDialogTests
                                                     Feld(Of CheckBox)(f, "rdbSMS").Checked = True
                                                     Feld(Of C1DateEdit)(f, "jsccStartDate").Value = #3/5/2026 9:00:00 AM#
                                                     Feld(Of Button)(f, "bnnetschliessen").PerformClick()
-                                                End Sub)
+                                                End Sub, False)
         Assert.Equal(#3/2/2026 8:00:00 AM#, oZurueck.TerminVon)
         Assert.Equal(0L, Verlauf("count(*)"))
         Assert.False(IO.File.Exists(m_oDb.AppPath & "sms.log"))

@@ -468,13 +468,12 @@ Partial Public Class clsTermine
         ' Both properties receive the same clsTermin instance. Changes the dialog makes through
         ' either property end up in that one object.
         frmNeuterminverschieben.TerminNEU = objterminID
-        frmNeuterminverschieben.ShowDialog()
-        ' The possibly changed appointment is handed back through the ByRef parameter. The method
-        ' returns True however the dialog was closed.
+        ' True only when the dialog saved the move; closing it without saving gives False.
+        TerminVerschiebenMobMonteur = (frmNeuterminverschieben.ShowDialog() = DialogResult.OK)
+        ' The possibly changed appointment is handed back through the ByRef parameter.
         objterminID = frmNeuterminverschieben.TerminALT
         frmNeuterminverschieben.Dispose()
         frmNeuterminverschieben = Nothing
-        Return True
     End Function
 #End Region
 

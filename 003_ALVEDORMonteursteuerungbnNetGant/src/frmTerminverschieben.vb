@@ -269,7 +269,8 @@ Public Class frmTerminverschieben
 
     ''' <summary>
     ''' The SMS is sent before the database is written. If no technician has a mobile number or
-    ''' SendSMS returns False, the method exits, nothing is saved, and the dialog stays open.
+    ''' SendSMS returns False, the method exits, nothing is saved, and the dialog stays open. The
+    ''' dialog result is OK only once the history row is written.
     ''' </summary>
     Private Sub bnnetspeichern_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles bnnetspeichern.Click
 
@@ -400,10 +401,10 @@ Public Class frmTerminverschieben
             tconnrs.Field("fkterminID") = TerminNEU.TerminID
             ' On a freshly added row these fields are blank, so the creator fields are filled on
             ' each save.
-            If CStr(tconnrs.Field("Createuser")) = "" Then
+            If Convert.ToString(tconnrs.Field("Createuser")) = "" Then
                 If Not BenutzerID Is Nothing Then tconnrs.Field("Createuser") = BenutzerID
             End If
-            If CStr(tconnrs.Field("Createdate")) = "" Then tconnrs.Field("Createdate") = Now
+            If Convert.ToString(tconnrs.Field("Createdate")) = "" Then tconnrs.Field("Createdate") = Now
 
             If BenutzerID = Nothing Then
                 tconnrs.Field("Edituser") = ""
@@ -425,12 +426,15 @@ Public Class frmTerminverschieben
             tconnrs.Field("MMSync") = 0
 
             tconnrs.Update()
+            Me.DialogResult = DialogResult.OK
 
             tconndb.CloseDatabase()
             tconndb.Dispose()
             tconnrs = Nothing
 
         Catch exc1 As Exception
+            ErrorLog(exc1, "Fehler beim Speichern der Terminverschiebung (Save) [frmTerminverschieben]", enuLogType.Full, enuMessageType.MessageAndError, MessageBoxIcon.Exclamation, LoginInfo, AppPath, "Monteursteuerung.log")
+            tconndb.Dispose()
         End Try
 
         Me.Close()
