@@ -316,9 +316,11 @@ Public Class SchedulingTests
         m_oUsers.ohneMSGBoxen = True
         Assert.True(m_oUsers.SaveAnzeige(CStr(oABC.ID), "LEH", "2"))
         Assert.Equal("LEH", oA.oUsers(1).PersNr)
+        Dim sPersonen As Func(Of String) = Function() String.Join(",", Enumerable.Range(0, oA.oUsers.Count).Select(Function(i) oA.oUsers(i).PersNr))
         Assert.True(m_oUsers.Save(New clsUser With {.fkTerminID = oA.TerminID, .PersNr = "101", .PersArt = 1}))
-        Assert.Equal(1, oA.oUsers.Count)
-        Assert.Equal("101", oA.oUsers(0).PersNr)
+        Assert.Equal("100,LEH,101", sPersonen())
+        Assert.True(m_oUsers.Save(New clsUser With {.fkTerminID = oA.TerminID, .PersNr = "100", .PersArt = 1}))
+        Assert.Equal("LEH,101,100", sPersonen())
     End Sub
 
     <Fact>

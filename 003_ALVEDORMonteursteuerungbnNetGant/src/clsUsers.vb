@@ -493,9 +493,8 @@ adNewUDR:
 
         Dim R0 As Short
         Dim rs As New ALVEDOR.Basics.bnNETDbConn.clsConnRS
-        ' Delete removes every MontStrgPers row with this fkTerminID, not just activeUser's, so
-        ' Save leaves the appointment with exactly one assigned person, the one inserted below.
-        Delete(activeUser)
+        ' Only activeUser's own row of this appointment is replaced; the other assigned people stay.
+        DeleteSelUser(activeUser)
         Dim db As New ALVEDOR.Basics.bnNETDbConn.clsConnDB
         Dim db2 As New ALVEDOR.Basics.bnNETDBConnect.DBConnect
 
