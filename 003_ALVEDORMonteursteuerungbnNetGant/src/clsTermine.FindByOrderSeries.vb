@@ -666,7 +666,8 @@ Partial Public Class clsTermine
     Try
       rsTermine.SQL(SuchString, "findTermineNeu", ErrNr)
     Catch ex As Exception
-
+      conndb.Dispose()
+      Return (False)
     End Try
     If ErrNr <> 0 Then
       conndb.Dispose()

@@ -103,7 +103,8 @@ Partial Public Class clsTermine
             Try
                 rs.SQL(SQL1, "findTermineNeu", retVal)
             Catch ex As Exception
-
+                objList.Dispose()
+                Exit Function
             End Try
             If retVal <> 0 Then
                 objList.Dispose()

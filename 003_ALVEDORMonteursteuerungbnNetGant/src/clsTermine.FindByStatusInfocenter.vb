@@ -225,6 +225,8 @@ Partial Public Class clsTermine
         Try
             rsObj.SQL((sql), "findTermineNeu", err, 0)
         Catch ex As Exception
+            dbObj.Dispose()
+            Return False
         End Try
         If err <> 0 Then
             dbObj.Dispose()
@@ -353,6 +355,8 @@ Partial Public Class clsTermine
             Try
                 rsObj.SQL((sql), "findTermineNeu", err, 0)
             Catch ex As Exception
+                dbObj.Dispose()
+                Return False
             End Try
             If err <> 0 Then
                 dbObj.Dispose()

@@ -811,9 +811,10 @@ adNewUDR:
 
         rs.Database = db
         Try
-            ' SQL errors are swallowed; the count then comes from whatever the recordset holds.
             rs.SQL(strSQL, "findUserNeu", R0)
         Catch ex As Exception
+            db.Dispose()
+            Return False
         End Try
         
         If rs.RecordCount = 0 Then
@@ -860,6 +861,8 @@ adNewUDR:
         Try
             rs.SQL(strSQL, "findUserNeu", R0)
         Catch ex As Exception
+            db.Dispose()
+            Return False
         End Try
 
         If rs.RecordCount = 0 Then
@@ -905,6 +908,8 @@ adNewUDR:
         Try
             rs.SQL(strSQL, "findUserNeu", R0)
         Catch ex As Exception
+            db.Dispose()
+            Return False
         End Try
 
         If rs.RecordCount = 0 Then
