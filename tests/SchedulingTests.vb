@@ -384,6 +384,9 @@ Public Class SchedulingTests
         Assert.Equal(#12/2/2029 9:00#, m_oTermine(0).SyncDate)
         Assert.True(m_oUsers.SaveSyncDate(oA.oUsers(0).ID, #12/3/2029 9:00#))
         Assert.Equal(#12/3/2029 9:00#, oA.oUsers(0).SyncDate)
+        ' An appointment that is no longer there is not reported as synced.
+        Assert.False(m_oTermine.SaveSyncDate(New clsTermin With {.TerminID = 999}))
+        Assert.False(m_oTermine.SaveSyncDateTobit(New clsTermin With {.TerminID = 999}))
     End Sub
 
     <Fact>

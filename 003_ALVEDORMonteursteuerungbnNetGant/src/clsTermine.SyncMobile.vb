@@ -78,9 +78,15 @@ Partial Public Class clsTermine
             db.OpenDatabase(strDBPath, lRet, False, "", "")
         Catch objEx As Exception
             ErrorLog(objEx, "Fehler beim öffnen der Datenbank (Save) [clsTermine]", enuLogType.Full, enuMessageType.MessageAndError, MessageBoxIcon.Exclamation, LoginInfo, AppPath, "Monteursteuerung.log")
+            db.Dispose()
+            Return False
         End Try
         rs.Database = db 'DB setzen
         rs.SQL(sSQL, "save", lRet, 0)
+        If lRet <> 0 OrElse rs.RecordCount = 0 Then
+            db.Dispose()
+            Return False
+        End If
         Select Case "6"
             Case "6"
                 rs.Edit()
@@ -90,6 +96,8 @@ Partial Public Class clsTermine
                     rs.Field("EditDate") = objTermin.SyncDate
                     rs.Field("SyncDate") = objTermin.SyncDate
                 Catch
+                    db.Dispose()
+                    Return False
                 End Try
                 rs.Update() 'Satz in der DB Speichern
                 retval = True
@@ -247,9 +255,15 @@ Partial Public Class clsTermine
             db.OpenDatabase(strDBPath, lRet, False, "", "")
         Catch objEx As Exception
             ErrorLog(objEx, "Fehler beim öffnen der Datenbank (Save) [clsTermine]", enuLogType.Full, enuMessageType.MessageAndError, MessageBoxIcon.Exclamation, LoginInfo, AppPath, "Monteursteuerung.log")
+            db.Dispose()
+            Return False
         End Try
         rs.Database = db 'DB setzen
         rs.SQL(sSQL, "save", lRet, 0)
+        If lRet <> 0 OrElse rs.RecordCount = 0 Then
+            db.Dispose()
+            Return False
+        End If
         Select Case "6"
             Case "6"
                 rs.Edit()
@@ -257,6 +271,8 @@ Partial Public Class clsTermine
                     rs.Field("EditDate") = objTermin.SyncDate
                     rs.Field("SyncItemID") = objTermin.SyncItemID
                 Catch
+                    db.Dispose()
+                    Return False
                 End Try
                 rs.Update() 'Satz in der DB Speichern
                 SaveSyncDateTobit = True

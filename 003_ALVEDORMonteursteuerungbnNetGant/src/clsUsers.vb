@@ -1319,9 +1319,10 @@ adNewUDR:
                 rs.Edit()
 
                 Try
-                    ' A failed assignment is swallowed, and the row is still updated.
                     rs.Field("SyncDate") = Datum
                 Catch
+                    db.Dispose()
+                    Exit Function
                 End Try
                 rs.Update()
                 SaveSyncDate = True
