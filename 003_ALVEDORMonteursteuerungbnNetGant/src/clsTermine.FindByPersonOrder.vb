@@ -157,12 +157,12 @@ Partial Public Class clsTermine
         rs = New bnNETDbConn.clsConnRS
 
         Dim StrDatumErsterTag As String = "#" & Format(Firstdate, "MM") & "/" & Format(Firstdate, "dd") & "/" & Format(Firstdate, "yyyy") & "#"
-        Dim StrDatumLetzterTag As String = "#" & Format(LastDate, "MM") & "/" & Format(LastDate, "dd") & "/" & Format(LastDate, "yyyy") & "#"
+        Dim StrDatumLetzterTag As String = "#" & Format(LastDate, "MM") & "/" & Format(LastDate, "dd") & "/" & Format(LastDate, "yyyy") & " 23:59:59#"
 
         ' The four Or branches cover an appointment lying inside the range, spanning it, running
         ' across its start and running across its end. Together they match every appointment that
-        ' touches Firstdate to LastDate, edges included. The bounds carry no time of day, so each
-        ' stands for midnight at the start of that day.
+        ' touches Firstdate to LastDate, edges included. The time of day is dropped: the first bound is
+        ' midnight at the start of Firstdate, the last one the end of LastDate (23:59:59).
         SQL1 = "select * from MontStrgTermine where TerminID = " & objterminID.TerminID & " and Typ = '" & Replace(Filter, "'", "''") & "' and ((TerminVon >= " & StrDatumErsterTag & " and TerminBis <= " & StrDatumLetzterTag & ") or (TerminVon <= " & StrDatumErsterTag & " and TerminBis >= " & StrDatumLetzterTag & ") or (Terminvon <= " & StrDatumErsterTag & " and TerminBis >= " & StrDatumErsterTag & ") or (Terminvon <= " & StrDatumLetzterTag & " and TerminBis >= " & StrDatumLetzterTag & "))  ORDER BY TerminID;"
 
         objList = New bnNETDbConn.clsConnDB
@@ -282,7 +282,7 @@ Partial Public Class clsTermine
 
     ''' <summary>
     ''' Loads one staff member's appointments that overlap the date range, with the same four-branch
-    ''' overlap test and midnight bounds as FindFilter.
+    ''' overlap test and whole-day bounds as FindFilter.
     ''' </summary>
     Public Function Find(ByRef PersNr As String, ByVal Firstdate As Date, ByVal LastDate As Date) As Boolean
         Dim SQL1 As String
@@ -296,7 +296,7 @@ Partial Public Class clsTermine
         rs = New bnNETDbConn.clsConnRS
 
         Dim StrDatumErsterTag As String = "#" & Format(Firstdate, "MM") & "/" & Format(Firstdate, "dd") & "/" & Format(Firstdate, "yyyy") & "#"
-        Dim StrDatumLetzterTag As String = "#" & Format(LastDate, "MM") & "/" & Format(LastDate, "dd") & "/" & Format(LastDate, "yyyy") & "#"
+        Dim StrDatumLetzterTag As String = "#" & Format(LastDate, "MM") & "/" & Format(LastDate, "dd") & "/" & Format(LastDate, "yyyy") & " 23:59:59#"
 
         SQL1 = "SELECT MontStrgTermine.*, MontStrgPers.PersNr FROM MontStrgTermine INNER JOIN MontStrgPers ON MontstrgTermine.TerminID = MontStrgPers.fkTerminID WHERE (((MontStrgPers.PersNr)='" & Replace(PersNr, "'", "''") & "')) and ((TerminVon >= " & StrDatumErsterTag & " and TerminBis <= " & StrDatumLetzterTag & ") or (TerminVon <= " & StrDatumErsterTag & " and TerminBis >= " & StrDatumLetzterTag & ") or (Terminvon <= " & StrDatumErsterTag & " and TerminBis >= " & StrDatumErsterTag & ") or (Terminvon <= " & StrDatumLetzterTag & " and TerminBis >= " & StrDatumLetzterTag & "));"
 
@@ -411,7 +411,7 @@ Partial Public Class clsTermine
             SQL1 = "SELECT MontStrgTermine.* FROM[MontStrgTermine]WHERE MontstrgTermine.Typ = '" & Replace(AuftragsArt, "'", "''") & "' AND MontstrgTermine.TypNr = '" & Replace(Auftragsnummer, "'", "''") & "';"
         Else
             Dim StrDatumErsterTag As String = "#" & Format(Firstdate, "MM") & "/" & Format(Firstdate, "dd") & "/" & Format(Firstdate, "yyyy") & "#"
-            Dim StrDatumLetzterTag As String = "#" & Format(LastDate, "MM") & "/" & Format(LastDate, "dd") & "/" & Format(LastDate, "yyyy") & "#"
+            Dim StrDatumLetzterTag As String = "#" & Format(LastDate, "MM") & "/" & Format(LastDate, "dd") & "/" & Format(LastDate, "yyyy") & " 23:59:59#"
 
             SQL1 = "SELECT MontStrgTermine.* FROM[MontStrgTermine]WHERE MontstrgTermine.Typ = '" & Replace(AuftragsArt, "'", "''") & "' AND MontstrgTermine.TypNr = '" & Replace(Auftragsnummer, "'", "''") & "' and ((TerminVon >= " & StrDatumErsterTag & " and TerminBis <= " & StrDatumLetzterTag & ") or (TerminVon <= " & StrDatumErsterTag & " and TerminBis >= " & StrDatumLetzterTag & ") or (Terminvon <= " & StrDatumErsterTag & " and TerminBis >= " & StrDatumErsterTag & ") or (Terminvon <= " & StrDatumLetzterTag & " and TerminBis >= " & StrDatumLetzterTag & "));"
 
@@ -495,7 +495,7 @@ Partial Public Class clsTermine
 
         rs = New bnNETDbConn.clsConnRS
 
-        ' Here the time of day is kept, so the bounds are exact instants rather than midnight. The
+        ' Here the time of day is kept, so the bounds are exact instants rather than whole days. The
         ' date part has a fixed order, while ToLongTimeString follows the current culture's long
         ' time pattern.
         Dim StrDatumErsterTag As String = "#" & Format(Firstdate, "MM") & "/" & Format(Firstdate, "dd") & "/" & Format(Firstdate, "yyyy") & " " & Firstdate.ToLongTimeString & "#"

@@ -92,9 +92,10 @@ Partial Public Class clsTermine
         If Status <> "" Then Status = SqlInListe(Status)
         If BStatus <> "" Then BStatus = SqlInListe(BStatus)
         ' Jet date literal in month/day/year order built from separate parts, so the user's date
-        ' format does not change it. The time of day is dropped, and the whole date is compared.
+        ' format does not change it. The time of day is dropped, and the whole date is compared:
+        ' the range runs from midnight of Firstdate to the end of LastDate (23:59:59).
         fdate = "#" & Format(Firstdate, "MM") & "/" & Format(Firstdate, "dd") & "/" & Format(Firstdate, "yyyy") & "#"
-        ldate = "#" & Format(LastDate, "MM") & "/" & Format(LastDate, "dd") & "/" & Format(LastDate, "yyyy") & "#"
+        ldate = "#" & Format(LastDate, "MM") & "/" & Format(LastDate, "dd") & "/" & Format(LastDate, "yyyy") & " 23:59:59#"
         If Status = "" And BStatus = "" Then
             If Typ = "" And BTyp = "" Then
                 ' An appointment matches if it lies inside the range, spans it, or covers its

@@ -18,7 +18,7 @@ Partial Public Class clsTermine
         Dim rsTermine As New clsConnRS
         intDBErrVal = 0
         Dim strVon As String = "#" & Format(Firstdate, "MM") & "/" & Format(Firstdate, "dd") & "/" & Format(Firstdate, "yyyy") & "#"
-        Dim strBis As String = "#" & Format(LastDate, "MM") & "/" & Format(LastDate, "dd") & "/" & Format(LastDate, "yyyy") & "#"
+        Dim strBis As String = "#" & Format(LastDate, "MM") & "/" & Format(LastDate, "dd") & "/" & Format(LastDate, "yyyy") & " 23:59:59#"
 
         Dim sSQL As String = ""
         Dim m_datafilename As String

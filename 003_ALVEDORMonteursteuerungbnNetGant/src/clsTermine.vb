@@ -174,7 +174,7 @@ Partial Public Class clsTermine
 
         'Datum Aufbereiten
         sDatSQL1 = "#" & Format(Firstdate, "MM") & "/" & Format(Firstdate, "dd") & "/" & Format(Firstdate, "yyyy") & "#"
-        sDatSQL2 = "#" & Format(LastDate, "MM") & "/" & Format(LastDate, "dd") & "/" & Format(LastDate, "yyyy") & "#"
+        sDatSQL2 = "#" & Format(LastDate, "MM") & "/" & Format(LastDate, "dd") & "/" & Format(LastDate, "yyyy") & " 23:59:59#"
 
 
         sSQL = "select * from MontStrgTermine where ((TerminVon >= " & sDatSQL1 & " and TerminBis <= " & sDatSQL2 & ") or (TerminVon <= " & sDatSQL1 & " and TerminBis >= " & sDatSQL2 & ") or (Terminvon <= " & sDatSQL1 & " and TerminBis >= " & sDatSQL1 & ") or (Terminvon <= " & sDatSQL2 & " and TerminBis >= " & sDatSQL2 & ")) ORDER BY TerminID;"
@@ -232,7 +232,7 @@ Partial Public Class clsTermine
 
         'Datum Aufbereiten
         sDatSQL1 = "#" & Format(Firstdate, "MM") & "/" & Format(Firstdate, "dd") & "/" & Format(Firstdate, "yyyy") & "#"
-        sDatSQL2 = "#" & Format(LastDate, "MM") & "/" & Format(LastDate, "dd") & "/" & Format(LastDate, "yyyy") & "#"
+        sDatSQL2 = "#" & Format(LastDate, "MM") & "/" & Format(LastDate, "dd") & "/" & Format(LastDate, "yyyy") & " 23:59:59#"
 
 
         ' Status and BStatus are pasted into the SQL text as they are, so each non-empty list

@@ -671,9 +671,10 @@ adNewUDR:
         Dim rs As ALVEDOR.Basics.bnNETDbConn.clsConnRS = New ALVEDOR.Basics.bnNETDbConn.clsConnRS
         Dim R0 As Short
         ' The slashes are joined in by hand, so the culture's date separator never enters the Jet
-        ' literal; day 7 of month 11 gives #11/07/yyyy#. Time of day is dropped.
+        ' literal; day 7 of month 11 gives #11/07/yyyy#. Time of day is dropped; the last
+        ' day counts up to 23:59:59.
         Dim f1 As String = "#" & Format(Firstdate, "MM") & "/" & Format(Firstdate, "dd") & "/" & Format(Firstdate, "yyyy") & "#"
-        Dim f2 As String = "#" & Format(Lastdate, "MM") & "/" & Format(Lastdate, "dd") & "/" & Format(Lastdate, "yyyy") & "#"
+        Dim f2 As String = "#" & Format(Lastdate, "MM") & "/" & Format(Lastdate, "dd") & "/" & Format(Lastdate, "yyyy") & " 23:59:59#"
         ' The four OR terms select appointments that lie inside the range, span all of it, span
         ' its start, or span its end.
         Dim strSQL As String = "SELECT MontStrgPers.*, MontstrgTermine.TerminVon, MontstrgTermine.TerminBis FROM MontStrgTermine INNER JOIN MontStrgPers ON MontstrgTermine.TerminID = MontStrgPers.fkTerminID" & " WHERE MontStrgPers.PersNr = '" & Replace(PersNr, "'", "''") & "'and ((TerminVon >= " & f1 & " and TerminBis <= " & f2 & ") or (TerminVon <= " & f1 & " and TerminBis >= " & f2 & ") or (Terminvon <= " & f1 & " and TerminBis >= " & f1 & ") or (Terminvon <= " & f2 & _
