@@ -21,7 +21,7 @@ Module Appointments
         Console.WriteLine("Neuer Termin: " & oNeu.TerminID)
 
         ' The range bounds are whole days: from the first day's midnight to the midnight after the last.
-        oTermine.Find(dVon.Date, dBis.Date.AddDays(1))
+        oTermine.Find(dVon.Date, dBis.Date)
         For i As Integer = 0 To oTermine.Count - 1
             With oTermine(i)
                 Console.WriteLine("Termin " & .TerminID & ": " & .TerminVon & " - " & .TerminBis & " " & .Kurzbezeichnung)
