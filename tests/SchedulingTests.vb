@@ -214,7 +214,8 @@ Public Class SchedulingTests
 
     <Fact>
     Public Sub CreatesAnAppointmentWithItsTechniciansAndTheirPlannedHours()
-        Dim oA As clsTermin = Neu(T("A", #1/7/2030 8:00#, #1/7/2030 11:30#), "100", "101")
+        ' 102 has no working time, so he adds no planned hours.
+        Dim oA As clsTermin = Neu(T("A", #1/7/2030 8:00#, #1/7/2030 11:30#), "100", "101", "102")
         Assert.Equal(7.0, CDbl(m_oDb.Value("SELECT RAZ FROM MontStrgTermine WHERE TerminID = " & oA.TerminID)))
         Dim oLogin As New clsUser With {.fkTerminID = oA.TerminID, .PersNr = "LEH", .PersArt = 2}
         Assert.True(m_oUsers.addNew(oLogin, "A"))
@@ -363,10 +364,11 @@ Public Class SchedulingTests
         Assert.Equal(-1.0F, New clsTermin With {.Typ = "W", .TypNr = "ANL-2"}.SollZeit)
         Assert.Equal(-1.0F, New clsTermin With {.Typ = "P"}.SollZeit)
 
-        ' Order P-9: Monday 2020-01-06 with two technicians, Tuesday and Wednesday with one, and a Monday in 2030.
+        ' Order P-9: Monday 2020-01-06 with two technicians and 102 without working time, Tuesday and Wednesday
+        ' with one, and a Monday in 2030.
         For Each o As clsTermin In {T("A", #1/6/2020#, #1/6/2020 11:59:00 PM#), T("B", #1/7/2020#, #1/8/2020 11:59:00 PM#), T("C", #1/7/2030#, #1/7/2030 11:59:00 PM#)}
             o.TypNr = "P-9"
-            Neu(o, If(o.Kurzbezeichnung = "A", {"100", "101"}, {"100"}))
+            Neu(o, If(o.Kurzbezeichnung = "A", {"100", "101", "102"}, {"100"}))
         Next
         Assert.True(m_oTermine.Find("P-9"))
         Assert.Equal(5 * 8.5F, m_oTermine(0).IstZeit)

@@ -567,7 +567,9 @@ Public Class clsTermin
                             strErr = ""
                             olst.Init(AppPath, LoginInfo, BenutztEigeneGrdDaten)
                             olst.ermittleRAZ(lrs.Field("TerminVon"), lrs.Field("TerminBis"), _PersNr, iraz, strErr)
-                            sReturn = sReturn + iraz
+                            ' A negative value is ermittleRAZ's error code (no such technician or no
+                            ' working time), not hours.
+                            If iraz >= 0 Then sReturn = sReturn + iraz
                             ' The field is overwritten on every read, so it only holds the sum
                             ' from the last read.
                             mvar_blnIstZeit = sReturn
@@ -670,7 +672,7 @@ Public Class clsTermin
                             strErr = ""
                             olst.Init(AppPath, LoginInfo, BenutztEigeneGrdDaten)
                             olst.ermittleRAZ(lrs.Field("TerminVon"), lrs.Field("TerminBis"), _PersNr, iraz, strErr)
-                            sReturn = sReturn + iraz
+                            If iraz >= 0 Then sReturn = sReturn + iraz
                             mvar_blnIstZeitAktuell = sReturn
                             ' Reset after each add so a value left from one fitter is never added
                             ' again for the next.

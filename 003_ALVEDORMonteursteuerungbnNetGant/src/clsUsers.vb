@@ -1208,6 +1208,8 @@ adNewUDR:
             ' this calculation.
             StdSoll.ermittleRAZ(rs.Field("TerminVon"), rs.Field("TerminBis"), PersNR, sngRAZ, sErrorCode, sNoMSG)
 
+            ' A negative value is an error code (no such technician or no working time), not hours.
+            If sngRAZ < 0 Then sngRAZ = 0
             rs.Edit()
             ' The computed time is added to the stored value, so each call adds it again.
             rs.Field("RAZ") = (CSng(rs.Field("RAZ")) + sngRAZ)
