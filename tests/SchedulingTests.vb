@@ -292,6 +292,8 @@ Public Class SchedulingTests
         Assert.Equal("ABC", oC.oUsers(0).PersNr)
         Assert.True(m_oUsers.Delete(New clsUser With {.fkTerminID = oC.TerminID}))
         Assert.Equal(0, oC.oUsers.Count)
+        IO.File.WriteAllText(m_oDb.AppPath & "bnContrl.ini", "[Datenbanken]" & vbLf & "TerminDB=" & m_oDb.AppPath & "fehlt.db" & vbLf)
+        Assert.False(m_oUsers.Delete(New clsUser With {.fkTerminID = oC.TerminID}))
     End Sub
 
     <Fact>

@@ -554,9 +554,9 @@ adNewUDR:
             db.ExecuteSQL(strSQL)
         Catch ex As Exception
             ErrorLog(ex, "Fehler beim löschen eines Users (Delete) [clsUser]", modErrorLog.enuLogType.Full, modErrorLog.enuMessageType.MessageAndError, System.Windows.Forms.MessageBoxIcon.Exclamation, LoginInfo, AppPath, "Monteursteuerung.log")
+            Exit Function
         End Try
         rs = Nothing
-        ' True is returned even when the DELETE failed and was only logged.
         Delete = True
     End Function
     Public Function DeleteSelUser(ByRef objUser As clsUser) As Boolean
@@ -580,6 +580,7 @@ adNewUDR:
             db.ExecuteSQL(strSQL)
         Catch ex As Exception
             ErrorLog(ex, "Fehler beim löschen eines Users (delseluser) [clsUser]", modErrorLog.enuLogType.Full, modErrorLog.enuMessageType.MessageAndError, System.Windows.Forms.MessageBoxIcon.Exclamation, LoginInfo, AppPath, "Monteursteuerung.log")
+            Exit Function
         End Try
         rs = Nothing
         DeleteSelUser = True
@@ -606,6 +607,7 @@ adNewUDR:
             db.ExecuteSQL(strSQL)
         Catch ex As Exception
             ErrorLog(ex, "Fehler beim löschen eines Users (delSelUserGantt) [clsUser]", modErrorLog.enuLogType.Full, modErrorLog.enuMessageType.MessageAndError, System.Windows.Forms.MessageBoxIcon.Exclamation, LoginInfo, AppPath, "Monteursteuerung.log")
+            Exit Function
         End Try
         rs = Nothing
         DeleteSelUserGantt = True
