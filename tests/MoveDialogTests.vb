@@ -117,6 +117,17 @@ Public Class MoveDialogTests
         Assert.Equal(#3/2/2026 8:00:00 AM#, m_oDb.Value("SELECT TerminVon FROM MontStrgTermine WHERE TerminID = " & m_nTerminID))
     End Sub
 
+    <Fact>
+    Public Sub MovesAnAppointmentThatHasNoDateYet()
+        m_oDb.Run("UPDATE MontStrgTermine SET TerminVon = NULL, TerminBis = NULL WHERE TerminID = " & m_nTerminID)
+        Dim oZurueck As clsTermin = Verschieben(Sub(f)
+                                                    Assert.Contains("Bisher: kein Termin vereinbart", Feld(Of TextBox)(f, "txtInterneBemerkung").Text)
+                                                    Feld(Of Button)(f, "bnnetspeichern").PerformClick()
+                                                End Sub)
+        Assert.Equal(#3/3/2026 9:00:00 AM#, oZurueck.TerminVon)
+        Assert.Equal(1L, Verlauf("count(*)"))
+    End Sub
+
     Public Sub Dispose() Implements IDisposable.Dispose
         m_oTermine.Dispose()
         m_oDb.Dispose()

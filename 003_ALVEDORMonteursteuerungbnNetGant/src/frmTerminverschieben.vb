@@ -58,6 +58,8 @@ Public Class frmTerminverschieben
         Catch
             tTermine.Find(tNewTermin)
         End Try
+        ' An appointment without a date yet lies outside every date range, so it is found by TerminID.
+        If tTermine.Count = 0 Then tTermine.Find(tNewTermin)
 
 
         ' When nothing is found, the form closes while still invisible, and none of the message
