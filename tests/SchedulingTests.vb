@@ -41,6 +41,11 @@ Public Class SchedulingTests
         Return String.Join(",", Enumerable.Range(0, m_oTermine.Count).Select(Function(i) m_oTermine(i).Kurzbezeichnung))
     End Function
 
+    ''' <summary>The personnel numbers of the people assigned to an appointment, in their order.</summary>
+    Private Shared Function Personen(ByVal oTermin As clsTermin) As String
+        Return String.Join(",", Enumerable.Range(0, oTermin.oUsers.Count).Select(Function(i) oTermin.oUsers(i).PersNr))
+    End Function
+
     <Fact>
     Public Sub FindsAnAppointmentByIDOrByItsFields()
         Dim oNeu As clsTermin = Neu(New clsTermin With {.Kurzbezeichnung = "Wartung Heizung", .Typ = "W", .TypNr = "ANL-1",
@@ -287,7 +292,7 @@ Public Class SchedulingTests
         Assert.True(m_oTermine.DeleteDamagedTermin(oB.TerminID))
 
         Assert.True(m_oUsers.DeleteSelUser(New clsUser With {.fkTerminID = oC.TerminID, .PersNr = "101"}))
-        Assert.Equal("100,ABC", String.Join(",", Enumerable.Range(0, oC.oUsers.Count).Select(Function(i) oC.oUsers(i).PersNr)))
+        Assert.Equal("100,ABC", Personen(oC))
         Assert.True(m_oUsers.DeleteSelUserGantt(oC.oUsers(0)))
         Assert.Equal("ABC", oC.oUsers(0).PersNr)
         Assert.True(m_oUsers.Delete(New clsUser With {.fkTerminID = oC.TerminID}))
@@ -326,11 +331,10 @@ Public Class SchedulingTests
         m_oUsers.ohneMSGBoxen = True
         Assert.True(m_oUsers.SaveAnzeige(CStr(oABC.ID), "LEH", "2"))
         Assert.Equal("LEH", oA.oUsers(1).PersNr)
-        Dim sPersonen As Func(Of String) = Function() String.Join(",", Enumerable.Range(0, oA.oUsers.Count).Select(Function(i) oA.oUsers(i).PersNr))
         Assert.True(m_oUsers.Save(New clsUser With {.fkTerminID = oA.TerminID, .PersNr = "101", .PersArt = 1}))
-        Assert.Equal("100,LEH,101", sPersonen())
+        Assert.Equal("100,LEH,101", Personen(oA))
         Assert.True(m_oUsers.Save(New clsUser With {.fkTerminID = oA.TerminID, .PersNr = "100", .PersArt = 1}))
-        Assert.Equal("LEH,101,100", sPersonen())
+        Assert.Equal("LEH,101,100", Personen(oA))
     End Sub
 
     <Fact>
